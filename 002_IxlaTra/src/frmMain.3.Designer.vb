@@ -1,0 +1,52 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents OpenDirectoryInExplorerToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents SelectColumnsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FileListColumn_PulseWidth As System.Windows.Forms.ColumnHeader
+    Friend WithEvents LinkList As System.Windows.Forms.ListView
+    Friend WithEvents ColumnNumber As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnPF As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnDistance As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnSplice As System.Windows.Forms.ColumnHeader
+    Friend WithEvents Column2pt As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnDBperKM As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnType As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ListView_EventList As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader_EventID As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader_Distance As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader_EventLoss As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader_dBPerDist As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader_Type As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader_PassFaill As System.Windows.Forms.ColumnHeader
+    Private WithEvents OTDR_Map As ZedGraph.ZedGraphControl
+    Friend WithEvents SplitContainer2 As System.Windows.Forms.SplitContainer
+    Friend WithEvents VScrollBar1 As System.Windows.Forms.VScrollBar
+    Private WithEvents OTDR_Graph As ZedGraph.ZedGraphControl
+    Friend WithEvents HScrollBar1 As System.Windows.Forms.HScrollBar
+    Friend WithEvents TabControl2 As System.Windows.Forms.TabControl
+    Friend WithEvents Tab_Identification As System.Windows.Forms.TabPage
+    Friend WithEvents Tab_Summary As System.Windows.Forms.TabPage
+    Friend WithEvents Tab_Thresholds As System.Windows.Forms.TabPage
+    Friend WithEvents Tab_EventTable As System.Windows.Forms.TabPage
+    Friend WithEvents Tab_Schematic As System.Windows.Forms.TabPage
+    Friend WithEvents PictureBox_Schematic As System.Windows.Forms.PictureBox
+    Friend WithEvents Panel_OTDRGraph As System.Windows.Forms.Panel
+    Friend WithEvents HelpProvider1 As System.Windows.Forms.HelpProvider
+    Friend WithEvents ColumnHeader_Reflectance As System.Windows.Forms.ColumnHeader
+    Friend WithEvents Event_ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ThisEvent_ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ModifyEvent_ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RemoveEvent_ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SetEndEvent_ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RecalculateEventLoss_ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ThisSpan_ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SetLaunch_ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolTip_MouseWheelMode As System.Windows.Forms.ToolTip
+    Private WithEvents OTDR_Preview As ZedGraph.ZedGraphControl
+    Friend WithEvents Tab_Measurements As System.Windows.Forms.TabPage
+    Friend WithEvents FileListColumn_Pass As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ListView_ProjectList As System.Windows.Forms.ListView
+    Friend WithEvents Column_ProjectName As System.Windows.Forms.ColumnHeader
+End Class
