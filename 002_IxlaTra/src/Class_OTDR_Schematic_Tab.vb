@@ -150,7 +150,7 @@ Public Class Class_OTDR_Schematic_Tab
             g.DrawString(lengthString, font, Brushes.Black, LengthStringRect, strFmt)
             g.DrawString(lossString, font, Brushes.Black, LossStringRect, strFmt)
 
-            g.DrawLine(Pens.Black, Me.rect.Left, Me.rect.Top + Me.rect.Height / 2, Me.rect.Right, Me.rect.Top + Me.rect.Height / 2)
+            g.DrawLine(Pens.Black, Me.rect.Left, CInt(Me.rect.Top + Me.rect.Height / 2), Me.rect.Right, CInt(Me.rect.Top + Me.rect.Height / 2))
         End Sub
 
         Public Overrides Sub CreateFromEvent(ByRef e As OTDR_Event_Class)
@@ -212,36 +212,36 @@ Public Class Class_OTDR_Schematic_Tab
             ' fork, and more than 4 a four-way fork followed by dashes. Any other count, including
             ' 3, 0 and negative values, gets the plain splice symbol.
             If PONSplitterCount = 2 Then
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.1 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.35 * Me.rect.Height, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.65 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.35 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.35 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.65 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.65 * Me.rect.Height)
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.1 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height), CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.35 * Me.rect.Height), CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.65 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.35 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.35 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.65 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.65 * Me.rect.Height))
             ElseIf PONSplitterCount = 4 Then
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.1 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.35 * Me.rect.Height, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.65 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.35 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.35 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.65 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.65 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.45 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.45 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.55 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.55 * Me.rect.Height)
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.1 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height), CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.35 * Me.rect.Height), CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.65 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.35 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.35 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.65 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.65 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.45 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.45 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.55 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.55 * Me.rect.Height))
             ElseIf PONSplitterCount > 4 Then
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.1 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.35 * Me.rect.Height, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.65 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.35 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.35 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.65 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.65 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.425 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.425 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.575 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.575 * Me.rect.Height)
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.1 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height), CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.35 * Me.rect.Height), CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.65 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.35 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.35 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.65 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.65 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.425 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.425 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.575 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.575 * Me.rect.Height))
 
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.55 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height, Me.rect.Left + 0.6 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height)
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.55 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height), CInt(Me.rect.Left + 0.6 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height))
 
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.65 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height, Me.rect.Left + 0.7 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height)
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.65 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height), CInt(Me.rect.Left + 0.7 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height))
 
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.75 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height, Me.rect.Left + 0.8 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height)
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.75 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height), CInt(Me.rect.Left + 0.8 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height))
 
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.85 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height)
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.85 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height))
             Else
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.1 * Me.rect.Width, Me.rect.Top + 0.4 * Me.rect.Height, Me.rect.Left + 0.4 * Me.rect.Width, Me.rect.Top + 0.4 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.4 * Me.rect.Width, Me.rect.Top + 0.4 * Me.rect.Height, Me.rect.Left + 0.6 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height)
-                g.DrawLine(Pens.Black, Me.rect.Left + 0.6 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height)
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.1 * Me.rect.Width), CInt(Me.rect.Top + 0.4 * Me.rect.Height), CInt(Me.rect.Left + 0.4 * Me.rect.Width), CInt(Me.rect.Top + 0.4 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.4 * Me.rect.Width), CInt(Me.rect.Top + 0.4 * Me.rect.Height), CInt(Me.rect.Left + 0.6 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height))
+                g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.6 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height))
             End If
         End Sub
 
@@ -307,11 +307,11 @@ Public Class Class_OTDR_Schematic_Tab
                 g.DrawString(lossString, font, Brushes.Red, LossStringRect, strFmt)
             End If
 
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.1 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height, Me.rect.Left + 0.4 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height)
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.4 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height, Me.rect.Left + 0.4 * Me.rect.Width, Me.rect.Top + 0.4 * Me.rect.Height)
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.4 * Me.rect.Width, Me.rect.Top + 0.4 * Me.rect.Height, Me.rect.Left + 0.6 * Me.rect.Width, Me.rect.Top + 0.4 * Me.rect.Height)
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.6 * Me.rect.Width, Me.rect.Top + 0.4 * Me.rect.Height, Me.rect.Left + 0.6 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height)
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.6 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height)
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.1 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height), CInt(Me.rect.Left + 0.4 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height))
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.4 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height), CInt(Me.rect.Left + 0.4 * Me.rect.Width), CInt(Me.rect.Top + 0.4 * Me.rect.Height))
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.4 * Me.rect.Width), CInt(Me.rect.Top + 0.4 * Me.rect.Height), CInt(Me.rect.Left + 0.6 * Me.rect.Width), CInt(Me.rect.Top + 0.4 * Me.rect.Height))
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.6 * Me.rect.Width), CInt(Me.rect.Top + 0.4 * Me.rect.Height), CInt(Me.rect.Left + 0.6 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height))
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.6 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height))
         End Sub
 
         Public Overrides Sub CreateFromEvent(ByRef e As OTDR_Event_Class)
@@ -377,9 +377,9 @@ Public Class Class_OTDR_Schematic_Tab
                 g.DrawString(lossString, font, Brushes.Red, LossStringRect, strFmt)
             End If
 
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.1 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height, Me.rect.Left + 0.4 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height)
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.4 * Me.rect.Width, Me.rect.Top + 0.6 * Me.rect.Height, Me.rect.Left + 0.6 * Me.rect.Width, Me.rect.Top + 0.4 * Me.rect.Height)
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.6 * Me.rect.Width, Me.rect.Top + 0.4 * Me.rect.Height, Me.rect.Left + 0.9 * Me.rect.Width, Me.rect.Top + 0.4 * Me.rect.Height)
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.1 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height), CInt(Me.rect.Left + 0.4 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height))
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.4 * Me.rect.Width), CInt(Me.rect.Top + 0.6 * Me.rect.Height), CInt(Me.rect.Left + 0.6 * Me.rect.Width), CInt(Me.rect.Top + 0.4 * Me.rect.Height))
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.6 * Me.rect.Width), CInt(Me.rect.Top + 0.4 * Me.rect.Height), CInt(Me.rect.Left + 0.9 * Me.rect.Width), CInt(Me.rect.Top + 0.4 * Me.rect.Height))
         End Sub
 
         Public Overrides Sub CreateFromEvent(ByRef e As OTDR_Event_Class)
@@ -442,8 +442,8 @@ Public Class Class_OTDR_Schematic_Tab
 
             g.DrawString(distanceString, font, Brushes.Black, DistanceStringRect, strFmt)
 
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.1 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height)
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.3 * Me.rect.Height, Me.rect.Left + 0.5 * Me.rect.Width, Me.rect.Top + 0.7 * Me.rect.Height)
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.1 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height), CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height))
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.3 * Me.rect.Height), CInt(Me.rect.Left + 0.5 * Me.rect.Width), CInt(Me.rect.Top + 0.7 * Me.rect.Height))
         End Sub
 
         Public Overrides Sub CreateFromEvent(ByRef e As OTDR_Event_Class)
@@ -505,10 +505,10 @@ Public Class Class_OTDR_Schematic_Tab
             stringRect = Rectangle.FromLTRB(Me.rect.Left, Me.rect.Bottom - 2 - Me.font.Height, Me.rect.Right, Me.rect.Bottom - 2)
             g.DrawString(lnkLossString, font, br, stringRect, strFmt)
 
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.2 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height, Me.rect.Left + 0.8 * Me.rect.Width, Me.rect.Top + 0.5 * Me.rect.Height)
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.8 * Me.rect.Width, Me.rect.Top + 0.3 * Me.rect.Height, Me.rect.Left + 0.8 * Me.rect.Width, Me.rect.Top + 0.7 * Me.rect.Height)
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.2 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height), CInt(Me.rect.Left + 0.8 * Me.rect.Width), CInt(Me.rect.Top + 0.5 * Me.rect.Height))
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.8 * Me.rect.Width), CInt(Me.rect.Top + 0.3 * Me.rect.Height), CInt(Me.rect.Left + 0.8 * Me.rect.Width), CInt(Me.rect.Top + 0.7 * Me.rect.Height))
 
-            g.DrawLine(Pens.Black, Me.rect.Left + 0.2 * Me.rect.Width, Me.rect.Top + 0.3 * Me.rect.Height, Me.rect.Left + 0.2 * Me.rect.Width, Me.rect.Top + 0.7 * Me.rect.Height)
+            g.DrawLine(Pens.Black, CInt(Me.rect.Left + 0.2 * Me.rect.Width), CInt(Me.rect.Top + 0.3 * Me.rect.Height), CInt(Me.rect.Left + 0.2 * Me.rect.Width), CInt(Me.rect.Top + 0.7 * Me.rect.Height))
         End Sub
 
         ''' <summary>

@@ -379,6 +379,11 @@ Public Class File_Selection_Interface
         Public data() As Byte
         Private readPointer As Integer
 
+        ''' <summary>Reply lengths in bytes of the 7000A commands.</summary>
+        Public Enum CV7000A_Comm_Array As Integer
+            BATTERY_LEVEL_CMD = 2
+        End Enum
+
         Public Sub New(ByVal byteLength As Integer)
             lengthInBytes = byteLength
             readPointer = 0

@@ -111,10 +111,10 @@ Public Class OTDR_Events_Class
 
         ' Default data.
         e.dBPerKilometer = 0
-        If frmMain.OTDR.Graph.Cursors.Item(0).Active Then
-            e.DistanceInKilometers = UoM.Convert_FromCurrent_ToKilometers(frmMain.OTDR.Graph.Cursors.Item(0).Distance)
+        If frmMain.OTDR.Graph.Cursors(0).Active Then
+            e.DistanceInKilometers = UoM.Convert_FromCurrent_ToKilometers(frmMain.OTDR.Graph.Cursors(0).Distance)
         Else
-            e.DistanceInKilometers = UoM.Convert_FromCurrent_ToKilometers(frmMain.OTDR.Graph.Cursors.Item(1).Distance)
+            e.DistanceInKilometers = UoM.Convert_FromCurrent_ToKilometers(frmMain.OTDR.Graph.Cursors(1).Distance)
         End If
         e.Flags.EOF = False
         e.Flags.PON_3_6_9 = False

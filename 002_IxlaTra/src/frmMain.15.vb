@@ -488,12 +488,12 @@ Partial Public Class frmMain
 
 #Region "Control Boxes (Misc Buttons)"
 
-    Public WithEvents TSB_LTS_chk1300 As System.Windows.Forms.ToolStripButton
-    Public WithEvents TSB_LTS_chk1310 As System.Windows.Forms.ToolStripButton
-    Public WithEvents TSB_LTS_chk1490 As System.Windows.Forms.ToolStripButton
-    Public WithEvents TSB_LTS_chk1550 As System.Windows.Forms.ToolStripButton
-    Public WithEvents TSB_LTS_chk1625 As System.Windows.Forms.ToolStripButton
-    Public WithEvents TSB_LTS_ViewButton As System.Windows.Forms.ToolStripButton
+    Public WithEvents TSB_LTS_chk1300 As New ToolStripButton
+    Public WithEvents TSB_LTS_chk1310 As New ToolStripButton
+    Public WithEvents TSB_LTS_chk1490 As New ToolStripButton
+    Public WithEvents TSB_LTS_chk1550 As New ToolStripButton
+    Public WithEvents TSB_LTS_chk1625 As New ToolStripButton
+    Public WithEvents TSB_LTS_ViewButton As New ToolStripButton
 #End Region
 
 End Class

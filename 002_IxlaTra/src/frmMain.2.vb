@@ -68,160 +68,25 @@ Partial Public Class frmMain
     Dim WithEvents DialogExtender As New FileDialogExtender.FileDialogExtender
 
     'Menu Bar Elements
-    Private Menu_File As New ToolStripMenuItem
-    Private Menu_File_Open As New ToolStripMenuItem
-    Private Menu_File_ExportCSV As New ToolStripMenuItem
-    Private Menu_File_Print As New ToolStripMenuItem
-    Private Menu_File_PrintPreview As New ToolStripMenuItem
-    Private Menu_File_PrintBatch As New ToolStripMenuItem
-    Private Menu_File_Exit As New ToolStripMenuItem
-    Private Menu_File_SaveScript As New ToolStripMenuItem("Save Script")
-    Private Menu_File_LoadScript As New ToolStripMenuItem("Load Script")
-    Private Menu_File_ClearScript As New ToolStripMenuItem("Clear Script")
-    Private Menu_Edit As New ToolStripMenuItem(My.Resources.str_Edit)
-    Private Menu_Edit_SetLaunch As New ToolStripMenuItem(My.Resources.str_Set_first_event_as_launch)
-    Private Menu_Edit_SetLaunch_Primary As New ToolStripMenuItem(My.Resources.str_Primary_trace)
-    Private Menu_Edit_SetLaunch_Selected As New ToolStripMenuItem(My.Resources.str_Selected_traces)
-    Private Menu_Edit_SetLaunch_Folder As New ToolStripMenuItem(My.Resources.str_All_traces_in_folder)
-    Private Menu_Edit_SetReceive As New ToolStripMenuItem(My.Resources.str_Set_last_event_as_receive)
-    Private Menu_Edit_SetReceive_Primary As New ToolStripMenuItem(My.Resources.str_Primary_trace)
-    Private Menu_Edit_SetReceive_Selected As New ToolStripMenuItem(My.Resources.str_Selected_traces)
-    Private Menu_Edit_SetReceive_Folder As New ToolStripMenuItem(My.Resources.str_All_traces_in_folder)
-    Private Menu_Edit_SetLaunchReceive As New ToolStripMenuItem(My.Resources.str_Set_first_and_last_event_as_launch_slash_receive)
-    Private Menu_Edit_SetLaunchReceive_Primary As New ToolStripMenuItem(My.Resources.str_Primary_trace)
-    Private Menu_Edit_SetLaunchReceive_Selection As New ToolStripMenuItem(My.Resources.str_Selected_traces)
-    Private Menu_Edit_SetLaunchReceive_Folder As New ToolStripMenuItem(My.Resources.str_All_traces_in_folder)
-    Private Menu_Edit_SetTestStandard_Primary As New ToolStripMenuItem(My.Resources.str_Set_test_standard_dash_Primary_trace)
-    Private Menu_Edit_SetTestStandard_Selection As New ToolStripMenuItem(My.Resources.str_Set_test_standard_dash_Selected_traces)
-    Private Menu_Edit_SetTestStandard_Folder As New ToolStripMenuItem(My.Resources.str_Set_test_standard_dash_All_traces_in_folder)
     ''' <summary>
     ''' Each standard needs its own item in the Primary, Selection and Folder menus. A ToolStripItem
     ''' can have only one owner, and adding it to a second drop-down removes it from the first.
     ''' </summary>
-    Private Menu_Edit_SetTestStandard_Primary_ANSI_TIA_568_3_E_2022 As New ToolStripMenuItem("ANSI/TIA 568.3-E: 2022")
-    Private Menu_Edit_SetTestStandard_Primary_ISO_IEC_14763_3_2014 As New ToolStripMenuItem("ISO/IEC 14763-3: 2014")
-    Private Menu_Edit_SetTestStandard_Primary_ISO_IEC_11801_2017 As New ToolStripMenuItem("ISO/IEC 11801: 2017")
-    Private Menu_Edit_SetTestStandard_Primary_EN_50173_2018 As New ToolStripMenuItem("EN 50173: 2018")
-    Private Menu_Edit_SetTestStandard_Primary_1G_SX_OM1 As New ToolStripMenuItem("1G-SX OM1")
-    Private Menu_Edit_SetTestStandard_Primary_1G_SX_OM2 As New ToolStripMenuItem("1G-SX OM2")
-    Private Menu_Edit_SetTestStandard_Primary_1G_LX_OMX As New ToolStripMenuItem("1G-LX OMx")
-    Private Menu_Edit_SetTestStandard_Primary_10G_S_OM3 As New ToolStripMenuItem("10G-S OM3")
-    Private Menu_Edit_SetTestStandard_Primary_10G_S_OM4 As New ToolStripMenuItem("10G-S OM4")
-    Private Menu_Edit_SetTestStandard_Primary_10G_LX4_OMX As New ToolStripMenuItem("10G-LX4 OMx")
-    Private Menu_Edit_SetTestStandard_Primary_40G_SR4_OM3 As New ToolStripMenuItem("40G-SR4 OM3")
-    Private Menu_Edit_SetTestStandard_Primary_40G_SR4_OM4 As New ToolStripMenuItem("40G-SR4 OM4")
-    Private Menu_Edit_SetTestStandard_Primary_100G_SR4_OM3 As New ToolStripMenuItem("100G-SR4 OM3")
-    Private Menu_Edit_SetTestStandard_Primary_100G_SR4_OM4 As New ToolStripMenuItem("100G-SR4 OM4")
-    Private Menu_Edit_SetTestStandard_Primary_100G_SR10_OM3 As New ToolStripMenuItem("100G-SR10 OM3")
-    Private Menu_Edit_SetTestStandard_Primary_100G_SR10_OM4 As New ToolStripMenuItem("100G-SR10 OM4")
-    Private Menu_Edit_SetTestStandard_Primary_1G_LX_SM As New ToolStripMenuItem("1G-LX SM")
     ''' <summary>
     ''' The text reads "10G-LX4 SM" and lines up with STANDARD_10G_LX4_SM, even though the field
     ''' name has no 4. The Selection and Folder counterparts follow the same pattern.
     ''' </summary>
-    Private Menu_Edit_SetTestStandard_Primary_10G_LX_SM As New ToolStripMenuItem("10G-LX4 SM")
-    Private Menu_Edit_SetTestStandard_Primary_10G_E_SM As New ToolStripMenuItem("10G-E SM")
-    Private Menu_Edit_SetTestStandard_Primary_10G_L_SM As New ToolStripMenuItem("10G-L SM")
-    Private Menu_Edit_SetTestStandard_Primary_40G_LR4_SM As New ToolStripMenuItem("40G-LR4 SM")
-    Private Menu_Edit_SetTestStandard_Primary_100G_LR4_SM As New ToolStripMenuItem("100G-LR4 SM")
-    Private Menu_Edit_SetTestStandard_Selection_ANSI_TIA_568_3_E_2022 As New ToolStripMenuItem("ANSI/TIA 568.3-E: 2022")
-    Private Menu_Edit_SetTestStandard_Selection_ISO_IEC_14763_3_2014 As New ToolStripMenuItem("ISO/IEC 14763-3: 2014")
-    Private Menu_Edit_SetTestStandard_Selection_ISO_IEC_11801_2017 As New ToolStripMenuItem("ISO/IEC 11801: 2017")
-    Private Menu_Edit_SetTestStandard_Selection_EN_50173_2018 As New ToolStripMenuItem("EN 50173: 2018")
-    Private Menu_Edit_SetTestStandard_Selection_1G_SX_OM1 As New ToolStripMenuItem("1G-SX OM1")
-    Private Menu_Edit_SetTestStandard_Selection_1G_SX_OM2 As New ToolStripMenuItem("1G-SX OM2")
-    Private Menu_Edit_SetTestStandard_Selection_1G_LX_OMX As New ToolStripMenuItem("1G-LX OMx")
-    Private Menu_Edit_SetTestStandard_Selection_10G_S_OM3 As New ToolStripMenuItem("10G-S OM3")
-    Private Menu_Edit_SetTestStandard_Selection_10G_S_OM4 As New ToolStripMenuItem("10G-S OM4")
-    Private Menu_Edit_SetTestStandard_Selection_10G_LX4_OMX As New ToolStripMenuItem("10G-LX4 OMx")
-    Private Menu_Edit_SetTestStandard_Selection_40G_SR4_OM3 As New ToolStripMenuItem("40G-SR4 OM3")
-    Private Menu_Edit_SetTestStandard_Selection_40G_SR4_OM4 As New ToolStripMenuItem("40G-SR4 OM4")
-    Private Menu_Edit_SetTestStandard_Selection_100G_SR4_OM3 As New ToolStripMenuItem("100G-SR4 OM3")
-    Private Menu_Edit_SetTestStandard_Selection_100G_SR4_OM4 As New ToolStripMenuItem("100G-SR4 OM4")
-    Private Menu_Edit_SetTestStandard_Selection_100G_SR10_OM3 As New ToolStripMenuItem("100G-SR10 OM3")
-    Private Menu_Edit_SetTestStandard_Selection_100G_SR10_OM4 As New ToolStripMenuItem("100G-SR10 OM4")
-    Private Menu_Edit_SetTestStandard_Selection_1G_LX_SM As New ToolStripMenuItem("1G-LX SM")
-    Private Menu_Edit_SetTestStandard_Selection_10G_LX_SM As New ToolStripMenuItem("10G-LX4 SM")
-    Private Menu_Edit_SetTestStandard_Selection_10G_E_SM As New ToolStripMenuItem("10G-E SM")
-    Private Menu_Edit_SetTestStandard_Selection_10G_L_SM As New ToolStripMenuItem("10G-L SM")
-    Private Menu_Edit_SetTestStandard_Selection_40G_LR4_SM As New ToolStripMenuItem("40G-LR4 SM")
-    Private Menu_Edit_SetTestStandard_Selection_100G_LR4_SM As New ToolStripMenuItem("100G-LR4 SM")
-    Private Menu_Edit_SetTestStandard_Folder_ANSI_TIA_568_3_E_2022 As New ToolStripMenuItem("ANSI/TIA 568.3-E: 2022")
-    Private Menu_Edit_SetTestStandard_Folder_ISO_IEC_14763_3_2014 As New ToolStripMenuItem("ISO/IEC 14763-3: 2014")
-    Private Menu_Edit_SetTestStandard_Folder_ISO_IEC_11801_2017 As New ToolStripMenuItem("ISO/IEC 11801: 2017")
-    Private Menu_Edit_SetTestStandard_Folder_EN_50173_2018 As New ToolStripMenuItem("EN 50173: 2018")
-    Private Menu_Edit_SetTestStandard_Folder_1G_SX_OM1 As New ToolStripMenuItem("1G-SX OM1")
-    Private Menu_Edit_SetTestStandard_Folder_1G_SX_OM2 As New ToolStripMenuItem("1G-SX OM2")
-    Private Menu_Edit_SetTestStandard_Folder_1G_LX_OMX As New ToolStripMenuItem("1G-LX OMx")
-    Private Menu_Edit_SetTestStandard_Folder_10G_S_OM3 As New ToolStripMenuItem("10G-S OM3")
-    Private Menu_Edit_SetTestStandard_Folder_10G_S_OM4 As New ToolStripMenuItem("10G-S OM4")
-    Private Menu_Edit_SetTestStandard_Folder_10G_LX4_OMX As New ToolStripMenuItem("10G-LX4 OMx")
-    Private Menu_Edit_SetTestStandard_Folder_40G_SR4_OM3 As New ToolStripMenuItem("40G-SR4 OM3")
-    Private Menu_Edit_SetTestStandard_Folder_40G_SR4_OM4 As New ToolStripMenuItem("40G-SR4 OM4")
-    Private Menu_Edit_SetTestStandard_Folder_100G_SR4_OM3 As New ToolStripMenuItem("100G-SR4 OM3")
-    Private Menu_Edit_SetTestStandard_Folder_100G_SR4_OM4 As New ToolStripMenuItem("100G-SR4 OM4")
-    Private Menu_Edit_SetTestStandard_Folder_100G_SR10_OM3 As New ToolStripMenuItem("100G-SR10 OM3")
-    Private Menu_Edit_SetTestStandard_Folder_100G_SR10_OM4 As New ToolStripMenuItem("100G-SR10 OM4")
-    Private Menu_Edit_SetTestStandard_Folder_1G_LX_SM As New ToolStripMenuItem("1G-LX SM")
-    Private Menu_Edit_SetTestStandard_Folder_10G_LX_SM As New ToolStripMenuItem("10G-LX4 SM")
-    Private Menu_Edit_SetTestStandard_Folder_10G_E_SM As New ToolStripMenuItem("10G-E SM")
-    Private Menu_Edit_SetTestStandard_Folder_10G_L_SM As New ToolStripMenuItem("10G-L SM")
-    Private Menu_Edit_SetTestStandard_Folder_40G_LR4_SM As New ToolStripMenuItem("40G-LR4 SM")
-    Private Menu_Edit_SetTestStandard_Folder_100G_LR4_SM As New ToolStripMenuItem("100G-LR4 SM")
-    Private Menu_Features As New ToolStripMenuItem(My.Resources.str_Features)
-    Private Menu_Features_MacroBend As New ToolStripMenuItem(My.Resources.str_Macro_Bend_Analysis)
-    Private Menu_Features_Bidirectional As New ToolStripMenuItem(My.Resources.str_Bi__directional_Analysis)
-    Private Menu_Features_FileTransfer As New ToolStripMenuItem(My.Resources.str_File_Transfer)
-    Private Menu_Features_Simulator As New ToolStripMenuItem(My.Resources.str_OTDR_Simulator)
-    Private Menu_Features_ReportLogo As New ToolStripMenuItem(My.Resources.str_Set_Report_Logo)
-    Private Menu_Features_ClearReportLogo As New ToolStripMenuItem(My.Resources.str_Clear_Report_Logo)
-    Private Menu_Features_IDGenerator As New ToolStripMenuItem("ID Generator")
-    Private Menu_Settings As New ToolStripMenuItem(My.Resources.str_Settings)
-    Private Menu_Settings_AnalysisMode As New ToolStripMenuItem(My.Resources.str_AnalysisMode)
-    Private Menu_Settings_AnalysisMode_Certification As New ToolStripMenuItem(My.Resources.str_Certification)
-    Private Menu_Settings_AnalysisMode_TroubleShooting As New ToolStripMenuItem(My.Resources.str_Troubleshooting)
-    Private Menu_Settings_GraphCursorSnap As New ToolStripMenuItem(My.Resources.str_Graph_Cursor_Snap)
-    Private Menu_Settings_GraphCursorSnap_ClickOnce As New ToolStripMenuItem(My.Resources.str_Click_Once)
-    Private Menu_Settings_GraphCursorSnap_ClickHold As New ToolStripMenuItem(My.Resources.str_Click_and_Hold)
-    Private Menu_Tools As New ToolStripMenuItem
-    Private Menu_Tools_Download As New ToolStripMenuItem
-    Private Menu_Tools_SetDirectory As New ToolStripMenuItem
-    Private Menu_Tools_Connect As New ToolStripMenuItem
-    Private Menu_Help As New ToolStripMenuItem
-    Private Menu_Help_7000AFirmwareUpdate As New ToolStripMenuItem
-    Private Menu_Help_LoadResourceFiles As New ToolStripMenuItem
-    Private Menu_Help_About As New ToolStripMenuItem
-    Private Menu_Help_Help As New ToolStripMenuItem
-    Private Menu_Help_Tutorial As New ToolStripMenuItem
 
     'Toolbar Elements
     Private TSB_Open As New ToolStripButton
-    Private TSB_Print As New ToolStripButton
-    Private TSB_PrintPreview As New ToolStripButton
     Private TSB_Header As New ToolStripButton
     Private TSB_Connect As New ToolStripButton
     Private TSB_Download As New ToolStripButton
     Private TSB_DownloadLTS As New ToolStripButton
     Private TSB_Upload As New ToolStripButton
-    Private TSB_IOR As New ToolStripDropDownButton
-    Private TSB_IOR_Box As New ToolStripTextBox
     Private TSB_LossMode As New ToolStripDropDownButton
-    Private TSB_LossMode_Hide As New ToolStripMenuItem
-    Private TSB_LossMode_Splice As New ToolStripMenuItem
-    Private TSB_LossMode_LSA As New ToolStripMenuItem
-    Private TSB_DBOffset As New ToolStripDropDownButton
-    Private TSB_DBOffset_Box As New ToolStripTextBox
     Private TSB_Unit As New ToolStripDropDownButton
-    Private TSB_Unit_Km As New ToolStripMenuItem
-    Private TSB_Unit_Kf As New ToolStripMenuItem
-    Private TSB_Unit_Mi As New ToolStripMenuItem
     Private TSB_Zoom As New ToolStripDropDownButton
-    Private TSB_Zoom_1x As New ToolStripMenuItem
-    Private TSB_Zoom_2x As New ToolStripMenuItem
-    Private TSB_Zoom_4x As New ToolStripMenuItem
-    Private TSB_Zoom_8x As New ToolStripMenuItem
-    Private TSB_Zoom_16x As New ToolStripMenuItem
-    Private TSB_ConnectionStatus As New ToolStripLabel
 
     'Serial Port Global Variables
     Private Connection As New ConnectionStruct
@@ -249,17 +114,9 @@ Partial Public Class frmMain
 
     'Graph Toolbar Panel Elements
     Public ScaleLabel As New ToolStripLabel("Scale =")
-    Public ScaleMinTextBox As New ToolStripTextBox
     Public DashLabel As New ToolStripLabel("-")
-    Public ScaleMaxTextBox As New ToolStripTextBox
     Public PassLabel As New ToolStripLabel("Pass Area =")
-    Public PassMinTextBox As New ToolStripTextBox
-    Public PassMaxTextBox As New ToolStripTextBox
     Public SpanLabel As New ToolStripLabel("Span =")
-    Public SpanBeginTextBox As New ToolStripTextBox
-    Public SpanEndTextBox As New ToolStripTextBox
-    Public AutoSizeButton As New ToolStripButton("Auto Scale")
-    Public PowerTilt As New ToolStripButton("Power Tilt")
     Public Seperator As New ToolStripSeparator
 
     'Optical Meter Plot Variables
@@ -274,36 +131,21 @@ Partial Public Class frmMain
     Public AvgText As New TextObj
 
     'Print And Print Preview Variables
-    Public OSA_PrintDocument As New Printing.PrintDocument
-    Public OSA_PrintDialog As New PrintDialog
-    Public OSA_PrintPreviewControl As New PrintPreviewControl
-    Public OSA_PrintPreviewDialog As New PrintPreviewDialog
 
     'Enable Script Commands and LTS
     Public ScriptInterruptFlag As Boolean = True
 
     'LTS Main Interface Buttons
-    Private TSB_TLS_SaveAsButton As New ToolStripButton
-    Private TSB_TLS_LoadButton As New ToolStripButton
-    Private TSB_TLS_ClearButton As New ToolStripButton
     Private TSB_LTS_JumpToLabel As New ToolStripLabel("Jump To File:")
-    Private TSB_LTS_JumpToTextBox As New ToolStripTextBox
     Private TSB_LTS_ShowWavelengthsLabel As New ToolStripLabel("Show Wavelengths:")
-    Private TSB_LTS_chk850 As New ToolStripButton
-    Private TSB_LTS_chk1300 As New ToolStripButton
-    Private TSB_LTS_chk1310 As New ToolStripButton
-    Private TSB_LTS_chk1490 As New ToolStripButton
-    Private TSB_LTS_chk1550 As New ToolStripButton
-    Private TSB_LTS_chk1625 As New ToolStripButton
     Private TSB_LTS_ViewLabel As New ToolStripLabel("View:")
-    Private TSB_LTS_ViewButton As New ToolStripButton
 
     'Serial Port Failed Warning - Used to Pop-Up warning message when serial port fails to detect USB device.
     Private SerialFailed As Boolean = False
 
     'Edit Root Variables - *****IMPORTANT********
     Private BrandedIcon As Icon = My.Resources.Application_Icon_Default
-    Private BrandedSplashImage As Image = My.Resources.splashscreenWELSAVO
+    Public Shared BrandedSplashImage As Image = My.Resources.splashscreenWELSAVO
     ''' <summary>
     ''' Built from the current user's Documents folder each time the form is created. Nothing here
     ''' checks that the folder exists.

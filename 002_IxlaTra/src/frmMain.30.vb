@@ -6,7 +6,6 @@ Partial Public Class frmMain
     ''' <summary>
     ''' This is the Windows virtual-key code for Print Screen.
     ''' </summary>
-    Private Const VK_SNAPSHOT As Integer = 44
 
 #Region "Enumerations and Collections"
 

@@ -46,16 +46,16 @@ Partial Class frmMain
     Friend WithEvents Loss As DataGridViewTextBoxColumn
     Friend WithEvents Budget As DataGridViewTextBoxColumn
     Friend WithEvents Margin As DataGridViewTextBoxColumn
-    Public WithEvents Menu_File As ToolStripMenuItem
-    Public WithEvents Menu_File_Open As ToolStripMenuItem
-    Public WithEvents Menu_File_ExportCSV As ToolStripMenuItem
-    Public WithEvents Menu_File_Print As ToolStripMenuItem
-    Public WithEvents Menu_File_PrintPreview As ToolStripMenuItem
-    Public WithEvents Menu_File_PrintBatch As ToolStripMenuItem
-    Public WithEvents Menu_File_Exit As ToolStripMenuItem
-    Public WithEvents Menu_File_SaveScript As ToolStripMenuItem
-    Public WithEvents Menu_File_LoadScript As ToolStripMenuItem
-    Public WithEvents Menu_File_ClearScript As ToolStripMenuItem
-    Public WithEvents Menu_Edit As ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetLaunch As ToolStripMenuItem
+    Public WithEvents Menu_File As New ToolStripMenuItem
+    Public WithEvents Menu_File_Open As New ToolStripMenuItem
+    Public WithEvents Menu_File_ExportCSV As New ToolStripMenuItem
+    Public WithEvents Menu_File_Print As New ToolStripMenuItem
+    Public WithEvents Menu_File_PrintPreview As New ToolStripMenuItem
+    Public WithEvents Menu_File_PrintBatch As New ToolStripMenuItem
+    Public WithEvents Menu_File_Exit As New ToolStripMenuItem
+    Public WithEvents Menu_File_SaveScript As New ToolStripMenuItem("Save Script")
+    Public WithEvents Menu_File_LoadScript As New ToolStripMenuItem("Load Script")
+    Public WithEvents Menu_File_ClearScript As New ToolStripMenuItem("Clear Script")
+    Public WithEvents Menu_Edit As New ToolStripMenuItem(My.Resources.str_Edit)
+    Public WithEvents Menu_Edit_SetLaunch As New ToolStripMenuItem(My.Resources.str_Set_first_event_as_launch)
 End Class

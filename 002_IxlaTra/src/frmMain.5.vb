@@ -13,7 +13,6 @@ Imports System.Security.Cryptography
 Imports Microsoft.Win32
 
 Imports ZedGraph
-Imports ZedGraph.CurveItem
 Imports ZedGraph.PointPairList
 Imports Ionic.Zip
 Imports System.Threading.Thread

@@ -1,33 +1,33 @@
 Partial Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Public WithEvents Menu_Edit_SetTestStandard_Primary_10G_L_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Primary_40G_LR4_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Primary_100G_LR4_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_ANSI_TIA_568_3_E_2022 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_ISO_IEC_14763_3_2014 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_ISO_IEC_11801_2017 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_EN_50173_2018 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_1G_SX_OM1 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_1G_SX_OM2 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_1G_LX_OMX As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_S_OM3 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_S_OM4 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_LX4_OMX As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_40G_SR4_OM3 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_40G_SR4_OM4 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_100G_SR4_OM3 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_100G_SR4_OM4 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_100G_SR10_OM3 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_100G_SR10_OM4 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_1G_LX_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_LX_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_E_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_L_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_40G_LR4_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Selection_100G_LR4_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_ANSI_TIA_568_3_E_2022 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_ISO_IEC_14763_3_2014 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_ISO_IEC_11801_2017 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_EN_50173_2018 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents Menu_Edit_SetTestStandard_Primary_10G_L_SM As New ToolStripMenuItem("10G-L SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Primary_40G_LR4_SM As New ToolStripMenuItem("40G-LR4 SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Primary_100G_LR4_SM As New ToolStripMenuItem("100G-LR4 SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_ANSI_TIA_568_3_E_2022 As New ToolStripMenuItem("ANSI/TIA 568.3-E: 2022")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_ISO_IEC_14763_3_2014 As New ToolStripMenuItem("ISO/IEC 14763-3: 2014")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_ISO_IEC_11801_2017 As New ToolStripMenuItem("ISO/IEC 11801: 2017")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_EN_50173_2018 As New ToolStripMenuItem("EN 50173: 2018")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_1G_SX_OM1 As New ToolStripMenuItem("1G-SX OM1")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_1G_SX_OM2 As New ToolStripMenuItem("1G-SX OM2")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_1G_LX_OMX As New ToolStripMenuItem("1G-LX OMx")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_S_OM3 As New ToolStripMenuItem("10G-S OM3")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_S_OM4 As New ToolStripMenuItem("10G-S OM4")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_LX4_OMX As New ToolStripMenuItem("10G-LX4 OMx")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_40G_SR4_OM3 As New ToolStripMenuItem("40G-SR4 OM3")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_40G_SR4_OM4 As New ToolStripMenuItem("40G-SR4 OM4")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_100G_SR4_OM3 As New ToolStripMenuItem("100G-SR4 OM3")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_100G_SR4_OM4 As New ToolStripMenuItem("100G-SR4 OM4")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_100G_SR10_OM3 As New ToolStripMenuItem("100G-SR10 OM3")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_100G_SR10_OM4 As New ToolStripMenuItem("100G-SR10 OM4")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_1G_LX_SM As New ToolStripMenuItem("1G-LX SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_LX_SM As New ToolStripMenuItem("10G-LX4 SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_E_SM As New ToolStripMenuItem("10G-E SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_10G_L_SM As New ToolStripMenuItem("10G-L SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_40G_LR4_SM As New ToolStripMenuItem("40G-LR4 SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Selection_100G_LR4_SM As New ToolStripMenuItem("100G-LR4 SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_ANSI_TIA_568_3_E_2022 As New ToolStripMenuItem("ANSI/TIA 568.3-E: 2022")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_ISO_IEC_14763_3_2014 As New ToolStripMenuItem("ISO/IEC 14763-3: 2014")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_ISO_IEC_11801_2017 As New ToolStripMenuItem("ISO/IEC 11801: 2017")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_EN_50173_2018 As New ToolStripMenuItem("EN 50173: 2018")
 End Class

@@ -329,6 +329,33 @@ Partial Public Class frmMain
         End If
     End Sub
 
+    ''' <summary>
+    ''' Makes newUnit the current unit, ticks its toolbar item and reloads the loaded traces, so the
+    ''' graph, cursors, tables and events are built again in the new unit.
+    ''' </summary>
+    Public Sub ChangeDistanceUnit(ByVal oldUnit As UoM.Unit, ByVal newUnit As UoM.Unit)
+        UoM.SetTo(newUnit)
+        TSB_Unit_Km.Checked = (newUnit = UoM.Unit.KILOMETERS)
+        TSB_Unit_Kf.Checked = (newUnit = UoM.Unit.KILOFEET)
+        TSB_Unit_Mi.Checked = (newUnit = UoM.Unit.MILES)
+
+        Dim paths As New List(Of String)
+        For Each t As OTDR_Trace_Class In OTDR.Graph.LoadedTraces
+            paths.Add(t.FilePath)
+        Next
+        If paths.Count = 0 Then Exit Sub
+        If OTDR.Graph.PrimaryTrace IsNot Nothing AndAlso paths.Remove(OTDR.Graph.PrimaryTrace.FilePath) Then
+            paths.Insert(0, OTDR.Graph.PrimaryTrace.FilePath)
+        End If
+        ClearTraces()
+        For Each path As String In paths
+            LoadTelcordiaTraceFromPath(path)
+        Next
+        For Each i As ListViewItem In ListView_FileList.Items
+            If OTDR.Graph.LoadedTraces.Contains(i.Name) Then i.ForeColor = OTDR.Graph.GraphControl.GraphPane.CurveList(i.Name).Color
+        Next
+    End Sub
+
     Public Sub OTDR_ToolBarClick_Zoom1x(ByVal sender As Object, ByVal e As EventArgs) Handles TSB_Zoom_1x.Click
         ChangeZoom(1, 1)
     End Sub

@@ -1,40 +1,40 @@
 Partial Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_1G_SX_OM1 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_1G_SX_OM2 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_1G_LX_OMX As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_S_OM3 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_S_OM4 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_LX4_OMX As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_40G_SR4_OM3 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_40G_SR4_OM4 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_100G_SR4_OM3 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_100G_SR4_OM4 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_100G_SR10_OM3 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_100G_SR10_OM4 As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_1G_LX_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_LX_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_E_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_L_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_40G_LR4_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Edit_SetTestStandard_Folder_100G_LR4_SM As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Features As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Features_MacroBend As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Features_Bidirectional As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Features_FileTransfer As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Features_Simulator As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Features_ReportLogo As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Features_ClearReportLogo As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Features_IDGenerator As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Settings As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Settings_AnalysisMode As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Settings_AnalysisMode_Certification As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Settings_AnalysisMode_TroubleShooting As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Settings_GraphCursorSnap As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Settings_GraphCursorSnap_ClickOnce As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Settings_GraphCursorSnap_ClickHold As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Tools As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Tools_Download As System.Windows.Forms.ToolStripMenuItem
-    Public WithEvents Menu_Tools_SetDirectory As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_1G_SX_OM1 As New ToolStripMenuItem("1G-SX OM1")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_1G_SX_OM2 As New ToolStripMenuItem("1G-SX OM2")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_1G_LX_OMX As New ToolStripMenuItem("1G-LX OMx")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_S_OM3 As New ToolStripMenuItem("10G-S OM3")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_S_OM4 As New ToolStripMenuItem("10G-S OM4")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_LX4_OMX As New ToolStripMenuItem("10G-LX4 OMx")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_40G_SR4_OM3 As New ToolStripMenuItem("40G-SR4 OM3")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_40G_SR4_OM4 As New ToolStripMenuItem("40G-SR4 OM4")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_100G_SR4_OM3 As New ToolStripMenuItem("100G-SR4 OM3")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_100G_SR4_OM4 As New ToolStripMenuItem("100G-SR4 OM4")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_100G_SR10_OM3 As New ToolStripMenuItem("100G-SR10 OM3")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_100G_SR10_OM4 As New ToolStripMenuItem("100G-SR10 OM4")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_1G_LX_SM As New ToolStripMenuItem("1G-LX SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_LX_SM As New ToolStripMenuItem("10G-LX4 SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_E_SM As New ToolStripMenuItem("10G-E SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_10G_L_SM As New ToolStripMenuItem("10G-L SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_40G_LR4_SM As New ToolStripMenuItem("40G-LR4 SM")
+    Public WithEvents Menu_Edit_SetTestStandard_Folder_100G_LR4_SM As New ToolStripMenuItem("100G-LR4 SM")
+    Public WithEvents Menu_Features As New ToolStripMenuItem(My.Resources.str_Features)
+    Public WithEvents Menu_Features_MacroBend As New ToolStripMenuItem(My.Resources.str_Macro_Bend_Analysis)
+    Public WithEvents Menu_Features_Bidirectional As New ToolStripMenuItem(My.Resources.str_Bi__directional_Analysis)
+    Public WithEvents Menu_Features_FileTransfer As New ToolStripMenuItem(My.Resources.str_File_Transfer)
+    Public WithEvents Menu_Features_Simulator As New ToolStripMenuItem(My.Resources.str_OTDR_Simulator)
+    Public WithEvents Menu_Features_ReportLogo As New ToolStripMenuItem(My.Resources.str_Set_Report_Logo)
+    Public WithEvents Menu_Features_ClearReportLogo As New ToolStripMenuItem(My.Resources.str_Clear_Report_Logo)
+    Public WithEvents Menu_Features_IDGenerator As New ToolStripMenuItem("ID Generator")
+    Public WithEvents Menu_Settings As New ToolStripMenuItem(My.Resources.str_Settings)
+    Public WithEvents Menu_Settings_AnalysisMode As New ToolStripMenuItem(My.Resources.str_AnalysisMode)
+    Public WithEvents Menu_Settings_AnalysisMode_Certification As New ToolStripMenuItem(My.Resources.str_Certification)
+    Public WithEvents Menu_Settings_AnalysisMode_TroubleShooting As New ToolStripMenuItem(My.Resources.str_Troubleshooting)
+    Public WithEvents Menu_Settings_GraphCursorSnap As New ToolStripMenuItem(My.Resources.str_Graph_Cursor_Snap)
+    Public WithEvents Menu_Settings_GraphCursorSnap_ClickOnce As New ToolStripMenuItem(My.Resources.str_Click_Once)
+    Public WithEvents Menu_Settings_GraphCursorSnap_ClickHold As New ToolStripMenuItem(My.Resources.str_Click_and_Hold)
+    Public WithEvents Menu_Tools As New ToolStripMenuItem
+    Public WithEvents Menu_Tools_Download As New ToolStripMenuItem
+    Public WithEvents Menu_Tools_SetDirectory As New ToolStripMenuItem
 End Class

@@ -63,6 +63,13 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
+    ''' The trend report's overview is the trace overview of the single-trace report.
+    ''' </summary>
+    Sub OTDR_PrintOverview_Trend(e As System.Drawing.Printing.PrintPageEventArgs, ByRef printVars As frmMain.Struct_PrintVars)
+        OTDR_PrintOverview(e, printVars)
+    End Sub
+
+    ''' <summary>
     ''' Draws the logo, the pass/fail mark, the report title and the bordered detail table with
     ''' notes. It then advances the cursor and sets the header flag.
     ''' </summary>
