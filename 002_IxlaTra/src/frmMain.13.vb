@@ -281,7 +281,8 @@ Partial Public Class frmMain
         ' Draw Title
         e.Graphics.DrawString("Trace Graph", printVars.subtitleFont, Brushes.Black, e.MarginBounds.Left, printVars.cursor.Y)
         ' The image comes from the clipboard, which replaces whatever the user had copied. Windows
-        ' Forms clipboard calls must run on an STA thread.
+        ' Forms clipboard calls must run on an STA thread. Where the clipboard holds no image (as
+        ' under Mono), the same image is taken from the graph itself.
         printVars.cursor.Y += 30
 
         ' Clear the clipboard for image retrieval
@@ -290,6 +291,7 @@ Partial Public Class frmMain
         OTDR.Graph.GraphControl.Copy(False)
         ' Retrieve data from the clipboard, store in graph_image
         graph_image = Clipboard.GetImage()
+        If graph_image Is Nothing Then graph_image = OTDR.Graph.GraphControl.MasterPane.GetImage()
         ' Draw graph
         e.Graphics.DrawImage(graph_image, e.MarginBounds.Left, printVars.cursor.Y, printVars.pageWidth, graph_height)
         ' The border is drawn after the image so the image does not cover it.

@@ -124,7 +124,7 @@ Partial Public Class frmMain
         TSB_LossMode.DropDownItems.Add(TSB_LossMode_LSA)
 
         ' If the saved mode matches none of the three names, no loss mode item starts checked.
-        If My.Settings.LossMode = "Hide" Then
+        If My.Settings.LossMode = "DbPerKm" Or My.Settings.LossMode = "2Point" Then
             TSB_LossMode_Hide.CheckState = CheckState.Checked
         ElseIf My.Settings.LossMode = "Splice" Then
             TSB_LossMode_Splice.CheckState = CheckState.Checked

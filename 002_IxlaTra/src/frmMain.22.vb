@@ -36,7 +36,7 @@ Partial Public Class frmMain
                 ' and Y to three.
                 myStream = My.Computer.FileSystem.OpenTextFileWriter(SaveFileDialog1.FileName, False)
 
-                For counter = 0 To OTDR.Graph.PrimaryTraceCurve.NPts
+                For counter = 0 To OTDR.Graph.PrimaryTraceCurve.NPts - 1
                     Dim a, b As Double
                     a = OTDR.Graph.PrimaryTraceCurve(counter).X
                     b = OTDR.Graph.PrimaryTraceCurve(counter).Y
