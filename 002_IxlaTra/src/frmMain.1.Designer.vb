@@ -1092,6 +1092,7 @@ Partial Class frmMain
         '
         Me.OSA_Tab_Page.Controls.Add(Me.SplitContainer5)
         Me.OSA_Tab_Page.Name = "OSA_Tab_Page"
+        Me.OSA_Tab_Page.Size = New System.Drawing.Size(942, 686)
         Me.OSA_Tab_Page.Text = "OSA"
         '
         'SplitContainer5
@@ -1196,6 +1197,7 @@ Partial Class frmMain
         '
         Me.TLS_Tab_Page.Controls.Add(Me.SplitContainer10)
         Me.TLS_Tab_Page.Name = "TLS_Tab_Page"
+        Me.TLS_Tab_Page.Size = New System.Drawing.Size(942, 686)
         Me.TLS_Tab_Page.Text = "TLS"
         '
         'SplitContainer10
@@ -1384,6 +1386,7 @@ Partial Class frmMain
         Me.LTS_Tab_Page.Controls.Add(Me.GroupBox_LTS_Images)
         Me.LTS_Tab_Page.Controls.Add(Me.GroupBox_LTS_Header)
         Me.LTS_Tab_Page.Name = "LTS_Tab_Page"
+        Me.LTS_Tab_Page.Size = New System.Drawing.Size(942, 686)
         Me.LTS_Tab_Page.Text = "LTS"
         '
         'DataGridView1

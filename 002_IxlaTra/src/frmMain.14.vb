@@ -17,9 +17,11 @@ Partial Public Class frmMain
         ' When Table has columns, the code assumes Table has at least 18 columns and 10 rows and
         ' Stats has 2 columns and 8 rows.
         If Table.Columns.Count > 0 Then        'In case columns aren't defined.                
-            Dim TableWidth = SplitContainer6.Panel2.Width
+            ' ClientSize, because under Mono a panel's Width and Height read 0 while it is hidden,
+            ' as the OSA page is once frmMain_Load removes it.
+            Dim TableWidth = SplitContainer6.Panel2.ClientSize.Width
             ' Ten equal rows fill the panel less 4 pixels, e.g. a height of 404 gives rows of 40.
-            Dim TableRowHeight = (SplitContainer6.Panel2.Height - 4) / 10
+            Dim TableRowHeight = (SplitContainer6.Panel2.ClientSize.Height - 4) / 10
             ' The 18 columns form 9 pairs that share 35% and 65% of the width, e.g. a width of 900
             ' gives 35 and 65 per pair, 900 in total. Fractional widths are rounded when assigned.
             Dim PrimaryColumnWidth = (TableWidth * 0.35) / 9
@@ -53,8 +55,8 @@ Partial Public Class frmMain
             Table.Rows(8).Height = TableRowHeight
             Table.Rows(9).Height = TableRowHeight
 
-            Dim StatsWidth = SplitContainer6.Panel1.Width / 2
-            Dim StatsRowHeight = SplitContainer6.Panel1.Height / 8
+            Dim StatsWidth = SplitContainer6.Panel1.ClientSize.Width / 2
+            Dim StatsRowHeight = SplitContainer6.Panel1.ClientSize.Height / 8
             Stats.Columns(0).Width = StatsWidth
             Stats.Columns(1).Width = StatsWidth
             Stats.Rows(0).Height = StatsRowHeight
