@@ -590,6 +590,10 @@ Public Class WELSAVO_OTDR_File
         BuildFixedParams(sor)
         BuildKeyEvents(sor)
         BuildDataPoints(sor)
+        ' Save always writes the TTI block, and its date replaces the UTC stamp when loaded.
+        With sor.CustomBlock
+            .Year = TimeStamp.Year : .Month = TimeStamp.Month : .Day = TimeStamp.Day : .Hour = TimeStamp.Hour : .Minute = TimeStamp.Minute
+        End With
 
         Return sor
     End Function
@@ -627,7 +631,9 @@ Public Class WELSAVO_OTDR_File
     Private Sub BuildSupplierParams(ByRef sor As Telcordia_SR4731_File)
         With sor.SupplierParamsBlock
             .RevisionNumber = 200
-            .SupName = "SYDANIA"
+            ' The program reads the event layout that KeyEventsBlock.Pack writes (and the TTI
+            ' spacing and 40 dB baseline used here) only for the supplier name "TTI".
+            .SupName = "TTI"
             .ModelNumber = "WELSAVO-OTDR"
             .SerialNumber = ""
         End With

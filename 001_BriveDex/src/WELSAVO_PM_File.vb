@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Text
 
 ''' <summary>
-''' Parses a power-meter upload by locating the magic string and reading one 58-byte record relative
+''' Parses a power-meter upload by locating the magic string and reading one 62-byte record relative
 ''' to it.
 ''' </summary>
 Public Class WELSAVO_PM_File
@@ -12,22 +12,22 @@ Public Class WELSAVO_PM_File
     Public Const MagicString As String = "WELSAVO_PM_FILE"
 
     ' Magic prefix and fixed-width string field widths
-    Private Const MagicFieldWidth As Integer = 12
+    Private Const MagicFieldWidth As Integer = 16 ' the 15-character magic and its NUL
     Private Const MagicSearchWindow As Integer = 16
 
-    ' Offsets into the 58-byte PMTestData_t record (relative to the start of the magic string)
-    Private Const OffsetName As Integer = 12             ' name[17]
-    Private Const OffsetGUID As Integer = 29             ' uint32
-    Private Const OffsetProjectGUID As Integer = 33      ' uint32
-    Private Const OffsetTimeStamp As Integer = 37        ' 5 x uint16 (year, month, day, hour, minute)
-    Private Const OffsetWavelength As Integer = 47       ' uint16
-    Private Const OffsetAbsolute As Integer = 49         ' int16, hundredths of dBm
-    Private Const OffsetRelative As Integer = 51         ' int16, hundredths of dB
-    Private Const OffsetModeFlag As Integer = 53         ' uint8, non-zero -> Relative mode
-    Private Const OffsetThreshold As Integer = 54        ' int16, hundredths
-    Private Const OffsetThresholdEnabled As Integer = 56 ' uint8
-    Private Const OffsetPassFlag As Integer = 57         ' uint8, non-zero -> Pass
-    Private Const RecordLength As Integer = 58 ' OffsetPassFlag + 1
+    ' Offsets into the 62-byte PMTestData_t record (relative to the start of the magic string)
+    Private Const OffsetName As Integer = 16             ' name[17]
+    Private Const OffsetGUID As Integer = 33             ' uint32
+    Private Const OffsetProjectGUID As Integer = 37      ' uint32
+    Private Const OffsetTimeStamp As Integer = 41        ' 5 x uint16 (year, month, day, hour, minute)
+    Private Const OffsetWavelength As Integer = 51       ' uint16
+    Private Const OffsetAbsolute As Integer = 53         ' int16, hundredths of dBm
+    Private Const OffsetRelative As Integer = 55         ' int16, hundredths of dB
+    Private Const OffsetModeFlag As Integer = 57         ' uint8, non-zero -> Relative mode
+    Private Const OffsetThreshold As Integer = 58        ' int16, hundredths
+    Private Const OffsetThresholdEnabled As Integer = 60 ' uint8
+    Private Const OffsetPassFlag As Integer = 61         ' uint8, non-zero -> Pass
+    Private Const RecordLength As Integer = 62 ' OffsetPassFlag + 1
 
     Private Const LevelScale As Double = 100.0
 
@@ -110,7 +110,7 @@ Public Class WELSAVO_PM_File
 
         Data = fileData
         ' Fields are read in sequence rather than through the offset constants, so the reads below
-        ' must stay in the order 12, 29, 33, 37, 47, 49, 51, 53, 54, 56, 57.
+        ' must stay in the order 16, 33, 37, 41, 51, 53, 55, 57, 58, 60, 61.
         Index = Base + WELSAVO_PM_File.MagicFieldWidth
 
         ' Read fields
