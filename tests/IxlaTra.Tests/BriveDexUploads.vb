@@ -14,8 +14,8 @@ Public Class BriveDexUploads
 
     ''' <summary>
     ''' A 42240-byte OTDR upload: range 4 km, 193.41 THz (1550 nm), 100 ns, optional threshold
-    ''' and event blocks, and trailer 0 (none), 1 (0xF001, IOR) or 2 (0xF002, IOR, count and
-    ''' resolution).
+    ''' and event blocks, and trailer 0 (none), 1 (0xF001, IOR 1.475) or 2 (0xF002, IOR 1.475,
+    ''' 8000 points and 0.5 m).
     ''' </summary>
     Public Shared Function OtdrUpload(Optional thresholds As Boolean = True, Optional events As Boolean = True,
                                       Optional trailer As Integer = 2, Optional range As Integer = 4) As Byte()
@@ -52,9 +52,9 @@ Public Class BriveDexUploads
             U16(b, SampleAt(i))
         Next
         If trailer = 1 Then
-            U16(b, &HF001) : U16(b, 1468)
+            U16(b, &HF001) : U16(b, 1475)
         ElseIf trailer = 2 Then
-            U16(b, &HF002) : U16(b, 1468) : U32(b, SamplePoints) : U16(b, 500)
+            U16(b, &HF002) : U16(b, 1475) : U32(b, SamplePoints) : U16(b, 500)
         End If
         b.AddRange(New Byte(WELSAVO_OTDR_File.UploadSizeInBytes - b.Count - 1) {})
         Return b.ToArray()
