@@ -18,15 +18,17 @@ Public Class BriveDexUploads
     ''' 8000 points and 0.5 m).
     ''' </summary>
     Public Shared Function OtdrUpload(Optional thresholds As Boolean = True, Optional events As Boolean = True,
-                                      Optional trailer As Integer = 2, Optional range As Integer = 4) As Byte()
+                                      Optional trailer As Integer = 2, Optional range As Integer = 4,
+                                      Optional frequency As Integer = 19341, Optional spliceLoss As Integer = 300,
+                                      Optional name As String = "Fiber 12") As Byte()
         Dim b As New List(Of Byte)
         b.Add(&HAA)
-        Text(b, "Fiber 12", 17)
+        Text(b, name, 17)
         U32(b, 1001) : U32(b, 2002)
         For Each v In {24, 5, 6, 7, 8} ' 2024-05-06 07:08
             U16(b, v)
         Next
-        For Each v In {range, 19341, 100, 64, 19341} ' the wavelength repeats the frequency: tunable
+        For Each v In {range, frequency, 100, 64, frequency} ' the wavelength repeats the frequency: tunable
             U16(b, v)
         Next
         If thresholds Then
@@ -38,7 +40,7 @@ Public Class BriveDexUploads
         End If
         If events Then
             U16(b, &HABDD)
-            Dim slots = {({2000, 1, 300, 0}), ({4000, 0, 500, -45000}), ({6000, 3, 0, -30000}), ({6000, 4, 800, 0})}
+            Dim slots = {({2000, 1, spliceLoss, 0}), ({4000, 0, 500, -45000}), ({6000, 3, 0, -30000}), ({6000, 4, 800, 0})}
             Dim labels = {"Splice", "Connector", "End", "Link"}
             For i = 0 To 19
                 Dim s = If(i < slots.Length, slots(i), New Integer() {0, 0, 0, 0})
@@ -49,7 +51,7 @@ Public Class BriveDexUploads
             Next
         End If
         For i = 0 To WELSAVO_OTDR_File.AccumulatorSize - 1
-            U16(b, SampleAt(i))
+            U16(b, SampleAt(i, spliceLoss))
         Next
         If trailer = 1 Then
             U16(b, &HF001) : U16(b, 1475)
@@ -61,11 +63,11 @@ Public Class BriveDexUploads
     End Function
 
     ''' <summary>Raw level in thousandths of a dB, falling 0.1 per point.</summary>
-    Private Shared Function SampleAt(i As Integer) As Integer
+    Private Shared Function SampleAt(i As Integer, spliceLoss As Integer) As Integer
         If i >= SamplePoints Then Return 1
         If i >= 6010 Then Return 2000
         Dim level = 30000 - i \ 10
-        If i >= 2000 Then level -= 300
+        If i >= 2000 Then level -= spliceLoss
         If i >= 4000 Then level -= 500
         If (i >= 4000 And i < 4006) Or i >= 6000 Then level += 3000
         Return level
@@ -90,10 +92,14 @@ Public Class BriveDexUploads
         Return b.ToArray()
     End Function
 
-    ''' <summary>Writes otdr_upload.tar and pm_upload.bin into folder.</summary>
+    ''' <summary>
+    ''' Writes otdr_upload.tar (1550 nm, 0.3 dB splice), otdr_1310.tar (1310 nm, 0.05 dB splice) and
+    ''' pm_upload.bin into folder.
+    ''' </summary>
     Public Shared Sub WriteSamples(folder As String)
         Directory.CreateDirectory(folder)
         File.WriteAllBytes(Path.Combine(folder, "otdr_upload.tar"), OtdrUpload())
+        File.WriteAllBytes(Path.Combine(folder, "otdr_1310.tar"), OtdrUpload(frequency:=22885, spliceLoss:=50))
         File.WriteAllBytes(Path.Combine(folder, "pm_upload.bin"), PmUpload())
     End Sub
 
