@@ -855,6 +855,12 @@ Partial Class frmMain
         Me.Tab_EventTable.Padding = New System.Windows.Forms.Padding(0, 32, 0, 0)
         Me.Tab_EventTable.Text = "Event Table"
         '
+        'LinkList
+        '
+        Me.LinkList.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.ColumnNumber, Me.ColumnPF, Me.ColumnDistance, Me.ColumnSplice, Me.Column2pt, Me.ColumnDBperKM, Me.ColumnType})
+        Me.LinkList.Name = "LinkList"
+        Me.LinkList.View = System.Windows.Forms.View.Details
+        '
         'ListView_EventList
         '
         Me.ListView_EventList.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.ColumnHeader_EventID, Me.ColumnHeader_PassFaill, Me.ColumnHeader_Distance, Me.ColumnHeader_EventLoss, Me.ColumnHeader_CumulativeLoss, Me.ColumnHeader_dBPerDist, Me.ColumnHeader_Reflectance, Me.ColumnHeader_Type})
