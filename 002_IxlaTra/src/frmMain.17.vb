@@ -316,13 +316,13 @@ Partial Public Class frmMain
     End Sub
 
     Public Function instrumentVersionNumberToString(ByVal v As Integer) As String
-        Dim M As Integer = CInt(v / 1000000)
+        Dim M As Integer = CInt(v \ 1000000)
         v -= M * 1000000
 
-        Dim mm As Integer = CInt(v / 10000)
+        Dim mm As Integer = CInt(v \ 10000)
         v -= mm * 10000
 
-        Dim bb As Integer = CInt(v / 100)
+        Dim bb As Integer = CInt(v \ 100)
         v -= bb * 100
 
         Dim bbb As Integer = v
@@ -534,7 +534,7 @@ Partial Public Class frmMain
         End If
 
         If Index_Debug_DumpDataflash > -1 Then
-            SerialPortData.Remove(0, Index_Debug_DumpDataflash + 19)
+            SerialPortData.Remove(0, Index_Debug_DumpDataflash + 18)
             Debug_ReceiveDataflashDump()
         End If
 
@@ -571,7 +571,7 @@ Partial Public Class frmMain
         Length <<= 8
         Length = Length Or SerialPortData.Read(3)
 
-        SerialPortData.Remove(0, 4)
+        SerialPortData.Remove(0, 3)
 
         Dim Data(Length - 1) As Byte
 
