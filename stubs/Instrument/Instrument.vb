@@ -3,7 +3,9 @@
 ' the Download* handlers and frmDebug expect an instrument to:
 '
 '   socat pty,raw,echo=0,link=/dev/ttyUSB9 pty,raw,echo=0,link=/tmp/instrument &
-'   mono Instrument.exe -brr 24 -model 12 -version 4660 [-flash flash.bin] [-port /tmp/instrument] file.sor file.lts ...
+'   mono Instrument.exe -brr 107 -model 12 -version 4660 [-flash flash.bin] [-port /tmp/instrument] file.sor file.lts ...
+'
+' The program's Mono SerialPort opens the pty only with mono-pty.config as its $HOME/.mono/config.
 '
 ' Until identified it sends "TTI" and the baud-rate byte (-brr; the program's BRRToBaudRate gives
 ' 100000000 / ((brr + 1) * 8)) once a second, and at once on 0x04. 0xCB is answered with "M", the
@@ -57,8 +59,13 @@ Module Instrument
         advertiser.Start()
 
         Do
-            Dim command = Port.ReadByte()
-            If command < 0 Then Return 0
+            Dim command As Integer
+            Try
+                command = Port.ReadByte()
+            Catch ex As IOException
+                command = -1
+            End Try
+            If command < 0 Then Console.WriteLine("link closed") : Return 0
             Select Case command
                 Case &H4
                     Console.WriteLine("0x04: disconnect")
