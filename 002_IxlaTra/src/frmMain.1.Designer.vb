@@ -378,6 +378,7 @@ Partial Class frmMain
         'TextBox_FileListDirectory
         '
         Me.TextBox_FileListDirectory.ContextMenuStrip = Me.ContextMenuStrip_FileListDirectoryTextBox
+        Me.TextBox_FileListDirectory.ContextMenu = Nothing 'Mono's own text box menu would stand before the strip
         Me.TextBox_FileListDirectory.Dock = System.Windows.Forms.DockStyle.Top
         Me.TextBox_FileListDirectory.Name = "TextBox_FileListDirectory"
         Me.TextBox_FileListDirectory.ReadOnly = True

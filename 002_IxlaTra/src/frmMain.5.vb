@@ -473,6 +473,8 @@ Partial Public Class frmMain
 
 #Region "File List"
     Private Sub TextBox_FileListDirectory_Click(sender As Object, e As EventArgs) Handles TextBox_FileListDirectory.Click
+        ' Mono raises Click for the right button too; that one opens the context menu.
+        If TypeOf e Is MouseEventArgs AndAlso CType(e, MouseEventArgs).Button = MouseButtons.Right Then Return
         FileList_SelectDirectory()
 
     End Sub
