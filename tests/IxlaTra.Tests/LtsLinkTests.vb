@@ -1,0 +1,59 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' The LTS sub-tab's power-meter link as Button_LTS_Measurement_Link_Click does it: SetFile fills
+''' the default frmMain's DataGridView_LTS, and the file saved on the trace is read back from its
+''' TTI_LTS block.
+''' </summary>
+Public Class LtsLinkTests
+
+    ''' <summary>The default instance that Class_OTDR_LTS_Tab writes to (My.Forms.frmMain).</summary>
+    Private Shared Function DefaultMain() As frmMain
+        Dim forms = Type.GetType("IxlaTra.My.MyProject, IxlaTra").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Return CType(forms.GetType().GetProperty("frmMain").GetValue(forms), frmMain)
+    End Function
+
+    <Fact>
+    Public Sub LinkedCsvShowsInTheTableAndSurvivesSaveAndReload()
+        Dim folder = Path.Combine(Path.GetTempPath(), "ltslink-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim pm As New WELSAVO_PM_File
+        Assert.True(pm.Parse(BriveDexUploads.PmUpload()))
+        Dim csvPath = Path.Combine(folder, "pm.csv")
+        pm.SaveAsCsv(csvPath)
+        Dim otdr As New WELSAVO_OTDR_File
+        Assert.True(otdr.Parse(BriveDexUploads.OtdrUpload()))
+        Dim sorPath = Path.Combine(folder, "trace.sor")
+        otdr.SaveAsTelcordiaFile(sorPath)
+
+        Dim tab As New Class_OTDR_LTS_Tab
+        tab.SetFile(csvPath)
+        Dim row = CType(DefaultMain().Controls.Find("DataGridView_LTS", True).Single(), DataGridView).Rows(0)
+        Assert.Equal({"1550", "-12.34", "-9.24", "-3.1"}, row.Cells.Cast(Of DataGridViewCell).Take(4).Select(Function(c) CStr(c.Value)))
+
+        Dim trace As New OTDR_Trace_Class(sorPath)
+        Assert.True(trace.Load())
+        trace.LTSFile = tab.File
+        Assert.True(trace.Save())
+
+        Dim reopened As New OTDR_Trace_Class(sorPath)
+        Assert.True(reopened.Load())
+        Assert.True(reopened.LTSFile.valid)
+        Assert.Equal(-12.34, reopened.LTSFile.measurements(0).absolute, 2)
+        Assert.Equal(1550, CInt(reopened.LTSFile.measurements(0).wavelength))
+    End Sub
+
+    <Fact>
+    Public Sub AFileOfNeitherKindIsLeftInvalidWithHeaderNotFound()
+        Dim csvPath = Path.Combine(Path.GetTempPath(), "ltslink-" & Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllText(csvPath, "hello,world" & vbCrLf & "1,2" & vbCrLf)
+        Dim tab As New Class_OTDR_LTS_Tab
+        tab.SetFile(csvPath)
+        ' Button_LTS_Measurement_Link_Click shows parseError and does not link an invalid file.
+        Assert.False(tab.File.valid)
+        Assert.Equal("Header not found", tab.File.parseError)
+    End Sub
+
+End Class
