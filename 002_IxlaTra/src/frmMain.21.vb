@@ -336,9 +336,11 @@ DONE:
 
     Public Function _7000A_GetEventPropagationTime(ByVal EventIndex As Integer) As Integer
         Dim Resolution_m As Double = GetPrimaryTraceResolutionInMetersPerPoint()
-        ' Metres divided by 0.0299792458, which is the speed of light in m/s scaled by 10^-10. For
-        ' example, index 1000 at 0.5 m per point gives 500 / 0.0299792458 ≈ 16678.
-        Return CInt(EventIndex * Resolution_m / 0.0299792458)
+        ' The round trip in the fibre in units of 100 ps, as the instrument's files (BriveDex)
+        ' store it, so an added event sorts among them: twice the metres times the IOR, divided by
+        ' 0.0299792458 (light in m per 100 ps). For example, index 1000 at 0.5 m per point and IOR
+        ' 1.475 gives 1475 / 0.0299792458 ≈ 49201.
+        Return CInt(EventIndex * Resolution_m * CDbl(OTDR.Graph.PrimaryTrace.IOR) * 2 / 0.0299792458)
     End Function
 
     ''' <summary>

@@ -15,12 +15,13 @@ Public Class BriveDexUploads
     ''' <summary>
     ''' A 42240-byte OTDR upload: range 4 km, 193.41 THz (1550 nm), 100 ns, optional threshold
     ''' and event blocks, and trailer 0 (none), 1 (0xF001, IOR 1.475) or 2 (0xF002, IOR 1.475,
-    ''' 8000 points and 0.5 m).
+    ''' 8000 points and 0.5 m). reversed measures the fibre from its far end: the connector
+    ''' event comes at 2000 and the splice event at 4000 (the trace samples stay as they are).
     ''' </summary>
     Public Shared Function OtdrUpload(Optional thresholds As Boolean = True, Optional events As Boolean = True,
                                       Optional trailer As Integer = 2, Optional range As Integer = 4,
                                       Optional frequency As Integer = 19341, Optional spliceLoss As Integer = 300,
-                                      Optional name As String = "Fiber 12") As Byte()
+                                      Optional name As String = "Fiber 12", Optional reversed As Boolean = False) As Byte()
         Dim b As New List(Of Byte)
         b.Add(&HAA)
         Text(b, name, 17)
@@ -40,7 +41,7 @@ Public Class BriveDexUploads
         End If
         If events Then
             U16(b, &HABDD)
-            Dim slots = {({2000, 1, spliceLoss, 0}), ({4000, 0, 500, -45000}), ({6000, 3, 0, -30000}), ({6000, 4, 800, 0})}
+            Dim slots = {({If(reversed, 4000, 2000), 1, spliceLoss, 0}), ({If(reversed, 2000, 4000), 0, 500, -45000}), ({6000, 3, 0, -30000}), ({6000, 4, 800, 0})}
             Dim labels = {"Splice", "Connector", "End", "Link"}
             For i = 0 To 19
                 Dim s = If(i < slots.Length, slots(i), New Integer() {0, 0, 0, 0})
