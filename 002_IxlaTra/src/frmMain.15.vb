@@ -313,8 +313,9 @@ Partial Public Class frmMain
         End If
 
         'Load Settings
-        If My.Settings.Units = UoM.Unit.KILOFEET Then OTDR_ToolBarClick_UnitKF(0, New EventArgs())
-        If My.Settings.Units = UoM.Unit.MILES Then OTDR_ToolBarClick_UnitMI(0, New EventArgs())
+        ' The toolbar handlers skip the unit already current, so the kept unit is ticked here.
+        If My.Settings.Units = UoM.Unit.KILOFEET Then ChangeDistanceUnit(UoM.Unit.KILOMETERS, UoM.Unit.KILOFEET)
+        If My.Settings.Units = UoM.Unit.MILES Then ChangeDistanceUnit(UoM.Unit.KILOMETERS, UoM.Unit.MILES)
 
         'READ SAVE TRAIL
         If Not My.Settings.FirstRun Then

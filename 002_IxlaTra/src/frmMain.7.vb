@@ -1,4 +1,4 @@
-Imports IxlaTra.CustomUnits
+﻿Imports IxlaTra.CustomUnits
 Imports ZedGraph
 Imports System.Threading
 
@@ -339,9 +339,15 @@ Partial Public Class frmMain
         TSB_Unit_Kf.Checked = (newUnit = UoM.Unit.KILOFEET)
         TSB_Unit_Mi.Checked = (newUnit = UoM.Unit.MILES)
 
+        ' The points are built in the trace file's own distance unit, and ChangePrimaryTrace takes
+        ' the unit from it, so each trace is given the new unit before it is saved and reloaded.
+        Dim unitCode As String = "mt"
+        If newUnit = UoM.Unit.KILOFEET Then unitCode = "kf"
+        If newUnit = UoM.Unit.MILES Then unitCode = "mi"
         Dim paths As New List(Of String)
         For Each t As OTDR_Trace_Class In OTDR.Graph.LoadedTraces
             paths.Add(t.FilePath)
+            t.DistanceUnit = unitCode
         Next
         If paths.Count = 0 Then Exit Sub
         If OTDR.Graph.PrimaryTrace IsNot Nothing AndAlso paths.Remove(OTDR.Graph.PrimaryTrace.FilePath) Then
