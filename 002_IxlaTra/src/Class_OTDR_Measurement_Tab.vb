@@ -48,14 +48,17 @@ Public Class Class_OTDR_Measurement_Tab
     End Sub
 
     ''' <summary>
-    ''' Reads both cursors, which Class_OTDR_Cursor.Refresh has measured on the primary trace. With
-    ''' no trace every value is blank. The 2-point values run from the nearer cursor to the farther.
+    ''' Measures both cursors again on the primary trace, since the load and IOR change call this
+    ''' before the graph refreshes the cursors. With no trace every value is blank. The 2-point
+    ''' values run from the nearer cursor to the farther.
     ''' </summary>
     Public Sub UpdateFromTrace(ByRef Trace As OTDR_Trace_Class)
         Dim values(6) As String
         If Trace IsNot Nothing AndAlso frmMain.OTDR.Graph.PrimaryTraceCurve IsNot Nothing Then
             Dim a As Class_OTDR_Cursor = frmMain.OTDR.Graph.Cursors(0)
             Dim b As Class_OTDR_Cursor = frmMain.OTDR.Graph.Cursors(1)
+            a.RefreshLossMeasurement()
+            b.RefreshLossMeasurement()
             Dim first As Integer = CInt(Math.Min(a.Index, b.Index))
             Dim second As Integer = CInt(Math.Max(a.Index, b.Index))
             Dim points = frmMain.OTDR.Graph.PrimaryTraceCurve.Points
