@@ -1,4 +1,4 @@
-﻿Imports IxlaTra.CustomUnits
+Imports IxlaTra.CustomUnits
 Imports ZedGraph
 Imports System.Threading
 
