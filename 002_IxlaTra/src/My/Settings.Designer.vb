@@ -161,7 +161,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("1")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("0")>  _
         Public Property Units() As Global.IxlaTra.UoM.Unit
             Get
                 Return CType(Me("Units"),Global.IxlaTra.UoM.Unit)
