@@ -63,14 +63,17 @@ Public Class BriveDexUploads
         Return b.ToArray()
     End Function
 
-    ''' <summary>Raw level in thousandths of a dB, falling 0.1 per point.</summary>
+    ''' <summary>
+    ''' Raw level in thousandths of a dB, falling 0.1 per point. The connector's and the end's
+    ''' reflections start one point after their events, so a span ends on the fibre's level.
+    ''' </summary>
     Private Shared Function SampleAt(i As Integer, spliceLoss As Integer) As Integer
         If i >= SamplePoints Then Return 1
         If i >= 6010 Then Return 2000
         Dim level = 30000 - i \ 10
         If i >= 2000 Then level -= spliceLoss
         If i >= 4000 Then level -= 500
-        If (i >= 4000 And i < 4006) Or i >= 6000 Then level += 3000
+        If (i > 4000 And i < 4007) Or i > 6000 Then level += 3000
         Return level
     End Function
 

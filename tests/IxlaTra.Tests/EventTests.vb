@@ -62,6 +62,7 @@ Public Class EventTests
         For Each ev As OTDR_Event_Class In t.Events.Collection
             If ev.Flags.Span Then
                 If ev.Flags.Launch Then found.Add("launch:" & ev.SpanEndIndex)
+                If ev.Flags.Receive Then found.Add("receive:" & ev.SpanEndIndex)
             Else
                 found.Add(ev.Index & If(ev.Flags.EOF, ":E", If(ev.Flags.Reflective, ":R", ":S")))
             End If
@@ -122,6 +123,43 @@ Public Class EventTests
         Assert.Equal(IxlaTra.My.Resources.str_Clear_Launch, Main.SetLaunch_ToolStripMenuItem.Text)
         Run("SetEventAsLaunch")
         Assert.DoesNotContain("launch:2000", OnDisk(p))
+        Main.ClearTraces()
+    End Sub
+
+    <Fact>
+    Public Sub ReceiveIsAnySpanButTheFirstAndEndsTheFibreAtTheEventBeforeIt()
+        StartMain()
+        Dim p = Sor(NewFolder(), "f.sor", BriveDexUploads.OtdrUpload())
+        Main.LoadTelcordiaTraceFromPath(p)
+        Main.TabControl2.SelectedTab = Main.Tab_EventTable
+
+        SelectRow(2000, span:=True)
+        Assert.False(Main.Button_EventSetReceive.Enabled)
+        SelectRow(6000, span:=True)
+        Assert.True(Main.Button_EventSetReceive.Enabled)
+        Run("SetEventAsReceive")
+        Assert.Equal({"2000:S", "4000:E", "receive:6000", "6000:R"}, OnDisk(p))
+
+        ' Cleared, the end goes to the event after the span.
+        SelectRow(6000, span:=True)
+        Assert.Equal(IxlaTra.My.Resources.str_Clear_Receive, Main.Button_EventSetReceive.Text)
+        Run("SetEventAsReceive")
+        Assert.Equal({"2000:S", "4000:R", "6000:E"}, OnDisk(p))
+        Main.ClearTraces()
+    End Sub
+
+    <Fact>
+    Public Sub RecalculateEventLossTakesTheLossFromTheTraceAndSavesIt()
+        StartMain()
+        ' Reversed, the file says 0.3 dB at 4000 where the trace steps down 0.5 dB.
+        Dim p = Sor(NewFolder(), "f.sor", BriveDexUploads.OtdrUpload(reversed:=True))
+        IxlaTra.My.MySettings.Default.LossMode = "2Point"
+        Main.LoadTelcordiaTraceFromPath(p)
+        SelectRow(4000)
+        GetType(frmMain).GetMethod("RecalculateEventLoss_ToolStripMenuItem_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, {Nothing, EventArgs.Empty})
+        Dim t As New OTDR_Trace_Class(p)
+        t.Load()
+        Assert.Equal(0.5, t.Events.Collection("4000").Loss, 2)
         Main.ClearTraces()
     End Sub
 
