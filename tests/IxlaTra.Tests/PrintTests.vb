@@ -1,0 +1,167 @@
+Imports System.Drawing
+Imports System.Drawing.Printing
+Imports System.IO
+
+''' <summary>
+''' The OTDR report that Print, Print Preview and Print Batch send out (clsPrintOTDRNew and the
+''' OTDR_Print* sections of frmMain's default instance), rendered through a PreviewPrintController
+''' as Print Preview does, then the rules that move a section to the next page. Help > Manual last.
+''' </summary>
+Public Class PrintTests
+
+    ''' <summary>The default instances that the program's own code uses.</summary>
+    Private Shared ReadOnly Property Main As frmMain
+        Get
+            Return IxlaTra.My.MyProject.Forms.frmMain
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Writes an upload as a .sor in a new folder and shows frmMain's default instance, whose Load
+    ''' builds the OTDR object the report code reads.
+    ''' </summary>
+    Private Shared Function SorFile(name As String, Optional frequency As Integer = 19341, Optional folder As String = Nothing) As String
+        Dim upload As New WELSAVO_OTDR_File
+        Assert.True(upload.Parse(BriveDexUploads.OtdrUpload(frequency:=frequency)))
+        If folder Is Nothing Then folder = Path.Combine(Path.GetTempPath(), "print-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        upload.SaveAsTelcordiaFile(Path.Combine(folder, name))
+        If Not Main.Visible Then Main.Show()
+        Main.ClearTraces()
+        Return Path.Combine(folder, name)
+    End Function
+
+    Private Shared Function Preview(report As clsPrintOTDRNew) As PreviewPageInfo()
+        Dim controller As New PreviewPrintController
+        report.PrintDocument.PrintController = controller
+        report.PrintDocument.Print()
+        Return controller.GetPreviewPageInfo()
+    End Function
+
+    ''' <summary>
+    ''' A page of the given margins on a white bitmap, as PrintPage hands it to the sections.
+    ''' </summary>
+    Private Shared Function Page(margins As Rectangle) As PrintPageEventArgs
+        Dim g = Graphics.FromImage(New Bitmap(850, 1100))
+        g.Clear(Color.White)
+        Return New PrintPageEventArgs(g, margins, New Rectangle(0, 0, 850, 1100), New PageSettings)
+    End Function
+
+    Private Shared Function PrintVars(y As Integer) As frmMain.Struct_PrintVars
+        Dim v = New clsPrintOTDRNew(New List(Of String)).printVars
+        v.trace = Main.OTDR.Graph.PrimaryTrace
+        v.pageWidth = 650
+        v.cellHeight = 20
+        v.cursor.Y = y
+        Return v
+    End Function
+
+    <Fact>
+    Public Sub PreviewOfThePrimaryTraceHoldsEverySectionAndTheGraphImage()
+        Dim sor = SorFile("fiber.sor")
+        Assert.True(Main.LoadTelcordiaTraceFromPath(sor))
+
+        Dim report = New clsPrintOTDRNew(sor)
+        Dim pages = Preview(report)
+
+        ' Header, overview and events on page 1; the graph and schematic do not fit below them.
+        Assert.Equal(2, pages.Length)
+        Dim p = report.printVars.printed
+        Assert.True(p.header And p.overview And p.LTS And p.eventTable And p.graph And p.schematic)
+        Assert.Equal(2, report.printVars.pageNumber)
+        ' The trace is drawn red from the graph's own image (the clipboard holds none under Mono),
+        ' inside the graph box under the "Trace Graph" title at the top of page 2.
+        Dim graphPage = CType(pages(1).Image, Bitmap)
+        Dim scale = graphPage.Width / 850.0
+        Dim red = 0
+        For x = CInt(100 * scale) To CInt(750 * scale) Step 2
+            For y = CInt(110 * scale) To CInt(370 * scale) Step 2
+                Dim c = graphPage.GetPixel(x, y)
+                If c.R > 200 And c.G < 80 And c.B < 80 Then red += 1
+            Next
+        Next
+        Assert.True(red > 50, "red pixels in the graph box: " & red)
+    End Sub
+
+    <Fact>
+    Public Sub SelectedFilesPrintOneReportEachWithPagesNumberedAcrossTheJob()
+        Dim first = SorFile("a_1310.sor", frequency:=22885)
+        Dim second = SorFile("b_1550.sor", folder:=Path.GetDirectoryName(first))
+
+        Dim report = New clsPrintOTDRNew(New List(Of String) From {first, second})
+        Assert.Equal(4, Preview(report).Length)
+        Assert.Equal(4, report.printVars.pageNumber)
+        ' Each page loads its file into frmMain; the last one stays loaded.
+        Assert.Equal(second, Main.OTDR.Graph.PrimaryTrace.FilePath)
+        Assert.Equal(2, report.traceCollection.Count)
+    End Sub
+
+    <Theory>
+    <InlineData(690, True)>
+    <InlineData(691, False)>
+    Public Sub GraphPrintsOnlyWhenTitleGraphAndReserveFitAboveTheBottomMargin(y As Integer, fits As Boolean)
+        Assert.True(Main.LoadTelcordiaTraceFromPath(SorFile("fiber.sor")))
+        Dim v = PrintVars(y)
+        ' 690 + 260 + 50 = 1000, the bottom margin.
+        Main.OTDR_PrintGraph(Page(New Rectangle(100, 100, 650, 900)), v)
+        Assert.Equal(fits, v.printed.graph)
+        Assert.Equal(If(fits, y + 30 + 260 + 20, y), v.cursor.Y)
+    End Sub
+
+    <Fact>
+    Public Sub EventTableBreaksAcrossPagesAndGoesOnFromTheNextRow()
+        Assert.True(Main.LoadTelcordiaTraceFromPath(SorFile("fiber.sor")))
+        Dim rows = Main.ListView_EventList.Items.Count
+        Assert.Equal(6, rows)
+        Dim v = PrintVars(956)
+
+        ' Below 1040 - 45 - 2 * 20 = 955 there is no room for title, header and a row: nothing is
+        ' drawn.
+        Dim margins As New Rectangle(100, 100, 650, 1040 - 100)
+        Main.OTDR_PrintEventTable(Page(margins), v)
+        Assert.False(v.printed.eventTable)
+        Assert.Equal(956, v.cursor.Y)
+
+        ' Title (30) and header (20) from 900, then rows until the next would pass one cell above
+        ' the bottom: 950 + 3 rows = 1010, and 1010 + 20 > 1040 - 20.
+        v.cursor.Y = 900
+        Main.OTDR_PrintEventTable(Page(margins), v)
+        Assert.False(v.printed.eventTable)
+        Assert.Equal(3, v.eventRowPosition)
+
+        v.cursor.Y = 80
+        Main.OTDR_PrintEventTable(Page(margins), v)
+        Assert.True(v.printed.eventTable)
+        Assert.Equal(rows, v.eventRowPosition)
+        Assert.Equal(80 + 30 + 20 + 3 * 20 + 20, v.cursor.Y)
+    End Sub
+
+    <Fact>
+    Public Sub SchematicWaitsForAFreshPageUnlessItIsAtTheTop()
+        Assert.True(Main.LoadTelcordiaTraceFromPath(SorFile("fiber.sor")))
+        Dim margins As New Rectangle(100, 100, 650, 900)
+
+        Dim low = PrintVars(950)
+        Main.OTDR_PrintSchematic(Page(margins), low)
+        Assert.False(low.printed.schematic)
+        Assert.Equal(950, low.cursor.Y)
+
+        Dim top = PrintVars(100)
+        Main.OTDR_PrintSchematic(Page(margins), top)
+        Assert.True(top.printed.schematic)
+        Assert.True(top.cursor.Y > 130)
+    End Sub
+
+    <Fact>
+    Public Sub ManualOpensTheHelpWindowOnTheManualPage()
+        Main.Menu_Help_Help_Click(Nothing, EventArgs.Empty)
+        Try
+            Assert.True(IxlaTra.My.MyProject.Forms.HelpWindow.Visible)
+            ' The page it is sent to; the WebBrowser has no engine under Mono, so its Url stays empty.
+            Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(GetType(frmMain).Assembly.Location), "manual", "manual.html")))
+        Finally
+            IxlaTra.My.MyProject.Forms.HelpWindow.Close()
+        End Try
+    End Sub
+
+End Class
