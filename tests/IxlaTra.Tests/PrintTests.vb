@@ -5,7 +5,8 @@ Imports System.IO
 ''' <summary>
 ''' The OTDR report that Print, Print Preview and Print Batch send out (clsPrintOTDRNew and the
 ''' OTDR_Print* sections of frmMain's default instance), rendered through a PreviewPrintController
-''' as Print Preview does, then the rules that move a section to the next page. Help > Manual last.
+''' as Print Preview does, then the rules that move a section to the next page; last the report
+''' logo and the Help menu, with their dialogs answered from a timer.
 ''' </summary>
 Public Class PrintTests
 
@@ -54,6 +55,31 @@ Public Class PrintTests
         v.cellHeight = 20
         v.cursor.Y = y
         Return v
+    End Function
+
+    ''' <summary>
+    ''' Runs a handler whose modal dialogs a timer answers from inside their loop: a file dialog
+    ''' gets fileName in its editable name box, and each dialog's accept button is pressed.
+    ''' Returns each dialog's title and, for a message box, its text (Mono keeps it in msgbox_text).
+    ''' </summary>
+    Private Shared Function Answer(handler As Action, Optional fileName As String = Nothing) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim timer As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler timer.Tick,
+            Sub()
+                Dim dialog = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).FirstOrDefault(Function(f) f.Modal And f.Visible)
+                If dialog Is Nothing Then Return
+                ' A dialog that will not take the answer is closed, so the test fails instead of hanging.
+                If seen.Count > 5 Then dialog.Close() : Return
+                Dim text = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                seen.Add(dialog.Text & If(text Is Nothing, "", ": " & CStr(text.GetValue(dialog))))
+                If text Is Nothing Then dialog.Controls.OfType(Of Windows.Forms.ComboBox)().First(Function(c) c.GetType() Is GetType(Windows.Forms.ComboBox) And c.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown).Text = fileName
+                CType(dialog.AcceptButton, Windows.Forms.Button).PerformClick()
+            End Sub
+        timer.Start()
+        handler()
+        timer.Stop()
+        Return seen
     End Function
 
     <Fact>
@@ -150,6 +176,37 @@ Public Class PrintTests
         Main.OTDR_PrintSchematic(Page(margins), top)
         Assert.True(top.printed.schematic)
         Assert.True(top.cursor.Y > 130)
+    End Sub
+
+    <Fact>
+    Public Sub ReportLogoIsStoredOnlyFromAnImageAndCleared()
+        Dim folder = Path.GetDirectoryName(SorFile("fiber.sor"))
+        Dim logo = Path.Combine(Microsoft.VisualBasic.FileIO.SpecialDirectories.MyDocuments, "PriteNor v2", "Logo", "logo")
+        Dim text = Path.Combine(folder, "notes.png")
+        File.WriteAllText(text, "not an image")
+        Dim png = Path.Combine(folder, "logo.png")
+        Call New Bitmap(40, 10).Save(png, Imaging.ImageFormat.Png)
+
+        Dim seen = Answer(Sub() Main.Menu_Features_ReportLogo_Click(Nothing, EventArgs.Empty), text)
+        Assert.Equal(2, seen.Count)
+        Assert.StartsWith("Error: ", seen(1))
+        Assert.False(File.Exists(logo))
+
+        Answer(Sub() Main.Menu_Features_ReportLogo_Click(Nothing, EventArgs.Empty), png)
+        Assert.Equal(File.ReadAllBytes(png), File.ReadAllBytes(logo))
+
+        Assert.Equal({"Success: Success"}, Answer(Sub() Main.Menu_Features_ClearReportLogo_Click(Nothing, EventArgs.Empty)))
+        Assert.False(File.Exists(logo))
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsTheVersionAndTheDisclaimer()
+        SorFile("fiber.sor")
+        Dim seen = Answer(Sub() Main.Menu_Help_About_Click(Nothing, EventArgs.Empty)).Single()
+        ' My.Application.Info.Version is the entry assembly's: the runner's here, IxlaTra's in the
+        ' program.
+        Assert.StartsWith("About: Version:" & vbCrLf & Reflection.Assembly.GetEntryAssembly().GetName().Version.ToString(), seen)
+        Assert.Contains("Disclaimer:" & vbCrLf & "THIS SOFTWARE IS PROVIDED ""AS IS""", seen)
     End Sub
 
     <Fact>
