@@ -178,6 +178,8 @@ Partial Public Class frmMain
 
                 OTDR.Graph.Refresh()
                 ScrollTimer_MapCursorDrag.Enabled = True
+                ' True keeps ZedGraph's own zoom drag off the map, as the main graph's handler does.
+                Return True
         End Select
 
     End Function
