@@ -252,9 +252,10 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Does nothing until a curve is plotted, and swallows the key so the box cannot be edited.
-    ''' Enter applies the typed offset.
+    ''' Enter applies the typed offset. KeyUp is handled too: under Mono, Enter closes the drop-down
+    ''' before KeyDown is raised. A second call with the same offset changes nothing.
     ''' </summary>
-    Public Sub OTDR_ToolBarClick_DBOffset(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TSB_DBOffset_Box.KeyDown
+    Public Sub OTDR_ToolBarClick_DBOffset(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TSB_DBOffset_Box.KeyDown, TSB_DBOffset_Box.KeyUp
         If OTDR.Graph.GraphControl.GraphPane.CurveList.Count = 0 Then
             e.SuppressKeyPress = True
             Exit Sub
