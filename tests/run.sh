@@ -1,19 +1,25 @@
 #!/bin/bash
 # Builds everything and runs the xunit tests under Mono and Xvfb; ends with "N passed, N failed".
+# Each test class runs in a process of its own: Mono's WinForms has crashed natively (SIGSEGV) when
+# one process ran every class's forms one after another, never when a class ran alone.
 set -e
 cd "$(dirname "$0")/.."
 dotnet build IxlaTra.slnx -c Release -nologo -v q
 runner=$(ls ${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 out=tests/IxlaTra.Tests/bin/Release/net48
-log=$(mktemp)
-set +e
-HOME=$(mktemp -d) MONO_IOMAP=all xvfb-run -a mono "$runner" "$out/IxlaTra.Tests.dll" -noappdomain -parallel none | tee "$log"
-rc=${PIPESTATUS[0]}
-set -e
-line=$(grep -E "Total: [0-9]+" "$log" | tail -1)
-total=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/')
-failed=$(echo "$line" | sed -E 's/.*Failed: ([0-9]+).*/\1/')
-errors=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')
-skipped=$(echo "$line" | sed -E 's/.*Skipped: ([0-9]+).*/\1/')
-echo "$((total - failed - skipped)) passed, $((failed + errors)) failed"
+passed=0; failed=0; rc=0
+for file in tests/IxlaTra.Tests/*Tests.vb; do
+  class=IxlaTra.Tests.$(basename "$file" .vb)
+  log=$(mktemp)
+  HOME=$(mktemp -d) MONO_IOMAP=all xvfb-run -a mono "$runner" "$out/IxlaTra.Tests.dll" -noappdomain -parallel none -class "$class" > "$log" 2>&1 || rc=1
+  grep -vE "xUnit.net Console Runner|Discover|Starting:|Finished:|TEST EXECUTION|Total:|X locale|^\s*$" "$log" || true
+  line=$(grep -E "Total: [0-9]+" "$log" | tail -1)
+  if [ -z "$line" ]; then echo "$class: the runner ended without a summary"; failed=$((failed + 1)); rc=1; continue; fi
+  total=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/')
+  fails=$(echo "$line" | sed -E 's/.*Failed: ([0-9]+).*/\1/')
+  errors=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')
+  skipped=$(echo "$line" | sed -E 's/.*Skipped: ([0-9]+).*/\1/')
+  passed=$((passed + total - fails - skipped)); failed=$((failed + fails + errors))
+done
+echo "$passed passed, $failed failed"
 exit $rc

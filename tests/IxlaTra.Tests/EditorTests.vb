@@ -12,12 +12,6 @@ Public Class EditorTests
     ''' frmMain's default instance (My.Forms.frmMain), which the editors and the Edit menu use; shown
     ''' once so its Load builds OTDR and the standards.
     ''' </summary>
-    Private Shared Function Main() As frmMain
-        Dim forms = GetType(frmMain).Assembly.GetType("IxlaTra.My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
-        Dim form As frmMain = forms.GetType().GetProperty("frmMain").GetValue(forms)
-        If Not form.Visible Then form.Show()
-        Return form
-    End Function
 
     ''' <summary>
     ''' Writes the sample trace (splice 0.3 dB, connector 0.5 dB, end) into a new folder, with a
@@ -185,7 +179,7 @@ Public Class EditorTests
     ''' </summary>
     <Fact>
     Public Sub StandardBudgetIsLengthTimesAttenuationPlusConnectorsAndSplicesUnlessLinkLossIsFixed()
-        Main()
+        Main.Refresh()
         Dim t = Reopen(Sample(NewFolder(), "a.sor", False))
         t.TestStandard = New frmMain.TestStandardClass(frmMain.STANDARD_ANSI_TIA_568_3_E_2022)
         t.DeterminePassFail()

@@ -8,11 +8,6 @@ Imports System.Reflection
 Public Class EventTests
 
     ''' <summary>The default instances that the program's own code uses.</summary>
-    Private Shared ReadOnly Property Main As frmMain
-        Get
-            Return IxlaTra.My.MyProject.Forms.frmMain
-        End Get
-    End Property
     Private Shared ReadOnly Property AddForm As frmAddEvent
         Get
             Return IxlaTra.My.MyProject.Forms.frmAddEvent

@@ -11,11 +11,6 @@ Imports System.IO
 Public Class PrintTests
 
     ''' <summary>The default instances that the program's own code uses.</summary>
-    Private Shared ReadOnly Property Main As frmMain
-        Get
-            Return IxlaTra.My.MyProject.Forms.frmMain
-        End Get
-    End Property
 
     ''' <summary>
     ''' Writes an upload as a .sor in a new folder and shows frmMain's default instance, whose Load

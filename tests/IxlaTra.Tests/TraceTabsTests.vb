@@ -9,11 +9,6 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class TraceTabsTests
 
-    Private Shared ReadOnly Property Main As frmMain
-        Get
-            Return IxlaTra.My.MyProject.Forms.frmMain
-        End Get
-    End Property
 
     ''' <summary>A 1550 nm trace in a fresh folder, loaded as the primary trace, in km.</summary>
     Private Shared Function Start() As String

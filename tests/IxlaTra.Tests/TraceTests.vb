@@ -9,11 +9,6 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class TraceTests
 
-    Private Shared ReadOnly Property Main As frmMain
-        Get
-            Return IxlaTra.My.MyProject.Forms.frmMain
-        End Get
-    End Property
 
     ''' <summary>A fresh folder with a 1550 nm and a 1310 nm trace; the main form shown, empty, in km.</summary>
     Private Shared Function Start() As String()
