@@ -68,15 +68,6 @@ Partial Public Class frmMain
     Dim WithEvents DialogExtender As New FileDialogExtender.FileDialogExtender
 
     'Menu Bar Elements
-    ''' <summary>
-    ''' Each standard needs its own item in the Primary, Selection and Folder menus. A ToolStripItem
-    ''' can have only one owner, and adding it to a second drop-down removes it from the first.
-    ''' </summary>
-    ''' <summary>
-    ''' The text reads "10G-LX4 SM" and lines up with STANDARD_10G_LX4_SM, even though the field
-    ''' name has no 4. The Selection and Folder counterparts follow the same pattern.
-    ''' </summary>
-
     'Toolbar Elements
     Private TSB_Open As New ToolStripButton
     Private TSB_Header As New ToolStripButton
