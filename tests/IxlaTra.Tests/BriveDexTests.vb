@@ -2,17 +2,11 @@ Imports System.IO
 
 Public Class BriveDexTests
 
-    Private Shared Function TempPath(name As String) As String
-        Dim folder = Path.Combine(Path.GetTempPath(), "brivedex-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Return Path.Combine(folder, name)
-    End Function
-
     <Fact>
     Public Sub OtdrUploadBecomesASorThatTheProgramLoadsWithEvents()
         Dim upload As New WELSAVO_OTDR_File
         Assert.True(upload.Parse(BriveDexUploads.OtdrUpload()))
-        Dim sorPath = TempPath("upload.sor")
+        Dim sorPath = Path.Combine(BriveDexUploads.NewFolder(), "upload.sor")
         upload.SaveAsTelcordiaFile(sorPath)
 
         Dim trace As New OTDR_Trace_Class(sorPath)
@@ -36,7 +30,7 @@ Public Class BriveDexTests
     Public Sub PmUploadBecomesACsvThatTheLtsTabReads()
         Dim upload As New WELSAVO_PM_File
         Assert.True(upload.Parse(BriveDexUploads.PmUpload()))
-        Dim csvPath = TempPath("upload.csv")
+        Dim csvPath = Path.Combine(BriveDexUploads.NewFolder(), "upload.csv")
         upload.SaveAsCsv(csvPath)
 
         ' What Class_OTDR_LTS_Tab.SetFile reads before it fills frmMain's grid.

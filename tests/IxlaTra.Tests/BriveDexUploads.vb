@@ -107,6 +107,23 @@ Public Class BriveDexUploads
         File.WriteAllBytes(Path.Combine(folder, "pm_upload.bin"), PmUpload())
     End Sub
 
+    ''' <summary>A new empty folder under the temporary folder.</summary>
+    Public Shared Function NewFolder() As String
+        Dim folder = Path.Combine(Path.GetTempPath(), "ixlatra-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    ''' <summary>Converts an OTDR upload through the library into folder\name and returns its path.</summary>
+    Public Shared Function WriteSor(folder As String, name As String, upload As Byte()) As String
+        Dim file As New WELSAVO_OTDR_File
+        Assert.True(file.Parse(upload))
+        Directory.CreateDirectory(folder)
+        Dim p = Path.Combine(folder, name)
+        file.SaveAsTelcordiaFile(p)
+        Return p
+    End Function
+
     Private Shared Sub U16(b As List(Of Byte), v As Integer)
         b.Add(CByte((v >> 8) And &HFF)) : b.Add(CByte(v And &HFF))
     End Sub

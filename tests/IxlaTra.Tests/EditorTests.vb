@@ -9,20 +9,11 @@ Imports System.Windows.Forms
 Public Class EditorTests
 
     ''' <summary>
-    ''' frmMain's default instance (My.Forms.frmMain), which the editors and the Edit menu use; shown
-    ''' once so its Load builds OTDR and the standards.
-    ''' </summary>
-
-    ''' <summary>
     ''' Writes the sample trace (splice 0.3 dB, connector 0.5 dB, end) into a new folder, with a
     ''' TREND block allowing splices up to 0.3 dB when trend is True.
     ''' </summary>
     Private Shared Function Sample(folder As String, name As String, Optional trend As Boolean = True) As String
-        Directory.CreateDirectory(folder)
-        Dim upload As New WELSAVO_OTDR_File
-        upload.Parse(BriveDexUploads.OtdrUpload())
-        Dim path = IO.Path.Combine(folder, name)
-        upload.SaveAsTelcordiaFile(path)
+        Dim path = BriveDexUploads.WriteSor(folder, name, BriveDexUploads.OtdrUpload())
         If trend Then
             Dim t As New OTDR_Trace_Class(path)
             t.Load()
@@ -33,10 +24,6 @@ Public Class EditorTests
             t.Save()
         End If
         Return path
-    End Function
-
-    Private Shared Function NewFolder() As String
-        Return Path.Combine(Path.GetTempPath(), "editors-" & Guid.NewGuid().ToString("N"))
     End Function
 
     Private Shared Function Reopen(path As String) As OTDR_Trace_Class
@@ -54,7 +41,7 @@ Public Class EditorTests
 
     <Fact>
     Public Sub HeaderEditorSaveWritesThePrimaryTracesHeader()
-        Dim path = Sample(NewFolder(), "a.sor", False)
+        Dim path = Sample(BriveDexUploads.NewFolder(), "a.sor", False)
         Dim form = OpenPrimary(path)
         Dim editor As New Form_TelcordiaHeaderEditor
         editor.Show()
@@ -96,7 +83,7 @@ Public Class EditorTests
     ''' </summary>
     <Fact>
     Public Sub HeaderSavedToAnotherFileKeepsItsCableAndFiberIds()
-        Dim folder = NewFolder()
+        Dim folder = BriveDexUploads.NewFolder()
         Dim primary = Sample(folder, "a.sor", False)
         Dim other = Sample(folder, "b.sor", False)
         OpenPrimary(primary)
@@ -114,7 +101,7 @@ Public Class EditorTests
 
     <Fact>
     Public Sub ThresholdEditorApplyToDirectoryWritesEveryListedFileAndThePassColumnFollows()
-        Dim folder = NewFolder()
+        Dim folder = BriveDexUploads.NewFolder()
         Dim a = Sample(folder, "a.sor")
         Dim b = Sample(folder, "b.sor")
         Dim form = OpenPrimary(a)
@@ -137,7 +124,7 @@ Public Class EditorTests
 
     <Fact>
     Public Sub EditMenuSetsLaunchReceiveAndStandardOnThePrimaryTrace()
-        Dim path = Sample(NewFolder(), "a.sor")
+        Dim path = Sample(BriveDexUploads.NewFolder(), "a.sor")
         Dim form = OpenPrimary(path)
         form.Menu_Edit_SetLaunchReceive_Primary_Click(Nothing, EventArgs.Empty)
         form.SetTestStandard_PrimaryTrace(frmMain.STANDARD_10G_E_SM)
@@ -156,7 +143,7 @@ Public Class EditorTests
     ''' </summary>
     <Fact>
     Public Sub OnlySpansMayBecomeLaunchOrReceive()
-        Dim form = OpenPrimary(Sample(NewFolder(), "a.sor", False))
+        Dim form = OpenPrimary(Sample(BriveDexUploads.NewFolder(), "a.sor", False))
         Dim events = form.OTDR.Graph.PrimaryTrace.Events.Collection.Cast(Of OTDR_Event_Class).ToList()
         Dim spans = events.Where(Function(e) e.Flags.Span).ToList()
         Dim point = events.First(Function(e) Not e.Flags.Span)
@@ -180,7 +167,7 @@ Public Class EditorTests
     <Fact>
     Public Sub StandardBudgetIsLengthTimesAttenuationPlusConnectorsAndSplicesUnlessLinkLossIsFixed()
         Main.Refresh()
-        Dim t = Reopen(Sample(NewFolder(), "a.sor", False))
+        Dim t = Reopen(Sample(BriveDexUploads.NewFolder(), "a.sor", False))
         t.TestStandard = New frmMain.TestStandardClass(frmMain.STANDARD_ANSI_TIA_568_3_E_2022)
         t.DeterminePassFail()
         Assert.True(t.Link.Length > 3)

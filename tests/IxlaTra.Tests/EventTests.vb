@@ -14,23 +14,9 @@ Public Class EventTests
         End Get
     End Property
 
-    Private Shared Function Sor(folder As String, name As String, upload As Byte()) As String
-        Dim file As New WELSAVO_OTDR_File
-        file.Parse(upload)
-        Dim p = Path.Combine(folder, name)
-        file.SaveAsTelcordiaFile(p)
-        Return p
-    End Function
-
-    Private Shared Function NewFolder() As String
-        Dim folder = Path.Combine(Path.GetTempPath(), "events-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Return folder
-    End Function
 
     ''' <summary>Shows the main form once and leaves it with no trace loaded.</summary>
     Private Shared Sub StartMain()
-        If Not Main.Visible Then Main.Show()
         Main.ClearTraces()
     End Sub
 
@@ -68,7 +54,7 @@ Public Class EventTests
     <Fact>
     Public Sub EventTableButtonsMoveTheCursorAndRewriteTheSor()
         StartMain()
-        Dim p = Sor(NewFolder(), "fiber12_1550.sor", BriveDexUploads.OtdrUpload())
+        Dim p = BriveDexUploads.WriteSor(BriveDexUploads.NewFolder(), "fiber12_1550.sor", BriveDexUploads.OtdrUpload())
         Assert.True(Main.LoadTelcordiaTraceFromPath(p))
         Dim graph = Main.OTDR.Graph
         Main.TabControl2.SelectedTab = Main.Tab_EventTable
@@ -124,7 +110,7 @@ Public Class EventTests
     <Fact>
     Public Sub ReceiveIsAnySpanButTheFirstAndEndsTheFibreAtTheEventBeforeIt()
         StartMain()
-        Dim p = Sor(NewFolder(), "f.sor", BriveDexUploads.OtdrUpload())
+        Dim p = BriveDexUploads.WriteSor(BriveDexUploads.NewFolder(), "f.sor", BriveDexUploads.OtdrUpload())
         Main.LoadTelcordiaTraceFromPath(p)
         Main.TabControl2.SelectedTab = Main.Tab_EventTable
 
@@ -147,7 +133,7 @@ Public Class EventTests
     Public Sub RecalculateEventLossTakesTheLossFromTheTraceAndSavesIt()
         StartMain()
         ' Reversed, the file says 0.3 dB at 4000 where the trace steps down 0.5 dB.
-        Dim p = Sor(NewFolder(), "f.sor", BriveDexUploads.OtdrUpload(reversed:=True))
+        Dim p = BriveDexUploads.WriteSor(BriveDexUploads.NewFolder(), "f.sor", BriveDexUploads.OtdrUpload(reversed:=True))
         IxlaTra.My.MySettings.Default.LossMode = "2Point"
         Main.LoadTelcordiaTraceFromPath(p)
         SelectRow(4000)
@@ -160,7 +146,7 @@ Public Class EventTests
 
     <Fact>
     Public Sub PassFailTakesTheTestStandardThenTrendDataThenTheFilesThresholds()
-        Dim t As New OTDR_Trace_Class(Sor(NewFolder(), "f.sor", BriveDexUploads.OtdrUpload()))
+        Dim t As New OTDR_Trace_Class(BriveDexUploads.WriteSor(BriveDexUploads.NewFolder(), "f.sor", BriveDexUploads.OtdrUpload()))
         t.Load()
         ' The file's own thresholds: .sor keeps one loss threshold (0.35 dB), which the connector
         ' (0.5 dB) also answers to, so the sample fails on its connector.
@@ -196,14 +182,14 @@ Public Class EventTests
     <Fact>
     Public Sub MacrobendFlagsSplicesThatLoseMoreThanAQuarterDbMoreAtTheLongerWavelength()
         StartMain()
-        Dim folder = NewFolder()
-        Dim p1310 = Sor(folder, "f_1310.sor", BriveDexUploads.OtdrUpload(frequency:=22885, spliceLoss:=50))
+        Dim folder = BriveDexUploads.NewFolder()
+        Dim p1310 = BriveDexUploads.WriteSor(folder, "f_1310.sor", BriveDexUploads.OtdrUpload(frequency:=22885, spliceLoss:=50))
         Dim msg As String = Nothing
 
         ' 0.30 against 0.05 is exactly 0.25 more: not a bend.
         For Each c In {({300, 0}), ({400, 1})}
             Main.ClearTraces()
-            Dim p1550 = Sor(folder, "f_1550_" & c(0) & ".sor", BriveDexUploads.OtdrUpload(spliceLoss:=c(0)))
+            Dim p1550 = BriveDexUploads.WriteSor(folder, "f_1550_" & c(0) & ".sor", BriveDexUploads.OtdrUpload(spliceLoss:=c(0)))
             Main.LoadTelcordiaTraceFromPath(p1550)
             Main.LoadTelcordiaTraceFromPath(p1310)
             Assert.True(Macrobend_Analysis.Analyze(msg))
@@ -225,9 +211,9 @@ Public Class EventTests
     <Fact>
     Public Sub BidirectionalAveragesTheLossesOfEventsThatMatchOnceTheSecondTraceIsReversed()
         StartMain()
-        Dim folder = NewFolder()
-        Dim a = Sor(folder, "a.sor", BriveDexUploads.OtdrUpload())
-        Dim b = Sor(folder, "b.sor", BriveDexUploads.OtdrUpload(spliceLoss:=100, reversed:=True))
+        Dim folder = BriveDexUploads.NewFolder()
+        Dim a = BriveDexUploads.WriteSor(folder, "a.sor", BriveDexUploads.OtdrUpload())
+        Dim b = BriveDexUploads.WriteSor(folder, "b.sor", BriveDexUploads.OtdrUpload(spliceLoss:=100, reversed:=True))
         Main.LoadTelcordiaTraceFromPath(a)
         Main.LoadTelcordiaTraceFromPath(b)
 
@@ -253,7 +239,7 @@ Public Class EventTests
 
         ' A trace of another wavelength does not fit.
         Main.ClearTraces()
-        Main.LoadTelcordiaTraceFromPath(Sor(folder, "c.sor", BriveDexUploads.OtdrUpload(frequency:=22885)))
+        Main.LoadTelcordiaTraceFromPath(BriveDexUploads.WriteSor(folder, "c.sor", BriveDexUploads.OtdrUpload(frequency:=22885)))
         Main.LoadTelcordiaTraceFromPath(a)
         Assert.False(Bidirectional_Analysis.Analyze(err))
         Assert.Equal(IxlaTra.My.Resources.str_The_loaded_traces_do_not_have_the_same_wavelength, err)

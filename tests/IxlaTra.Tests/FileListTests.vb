@@ -11,20 +11,12 @@ Public Class FileListTests
 
     Private Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
 
-    Private Shared Function MakeSor(folder As String, name As String, frequency As Integer) As String
-        Dim upload As New WELSAVO_OTDR_File
-        Assert.True(upload.Parse(BriveDexUploads.OtdrUpload(frequency:=frequency)))
-        Dim sorPath = Path.Combine(folder, name)
-        upload.SaveAsTelcordiaFile(sorPath)
-        Return sorPath
-    End Function
-
     <Fact>
     Public Sub ScanListsReadableTracesWithTheirColumnsAndSortsThem()
-        Dim folder = Path.Combine(Path.GetTempPath(), "filelist-" & Guid.NewGuid().ToString("N"))
+        Dim folder = BriveDexUploads.NewFolder()
         Directory.CreateDirectory(Path.Combine(folder, "Project2"))
-        MakeSor(folder, "b_1550.sor", 19341)
-        MakeSor(folder, "a_1310.sor", 22885)
+        BriveDexUploads.WriteSor(folder, "b_1550.sor", BriveDexUploads.OtdrUpload(frequency:=19341))
+        BriveDexUploads.WriteSor(folder, "a_1310.sor", BriveDexUploads.OtdrUpload(frequency:=22885))
         File.WriteAllBytes(Path.Combine(folder, "broken.sor"), New Byte(2999) {})
         ' My.Settings is the program's own (Friend); the scan reads FileDirectory from it.
         Dim settings = Type.GetType("IxlaTra.My.MySettings, IxlaTra").GetProperty("Default").GetValue(Nothing)

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 
 ''' <summary>
@@ -9,28 +8,18 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class LtsLinkTests
 
-    ''' <summary>The default instance that Class_OTDR_LTS_Tab writes to (My.Forms.frmMain).</summary>
-    Private Shared Function DefaultMain() As frmMain
-        Dim forms = Type.GetType("IxlaTra.My.MyProject, IxlaTra").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        Return CType(forms.GetType().GetProperty("frmMain").GetValue(forms), frmMain)
-    End Function
-
     <Fact>
     Public Sub LinkedCsvShowsInTheTableAndSurvivesSaveAndReload()
-        Dim folder = Path.Combine(Path.GetTempPath(), "ltslink-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
+        Dim folder = BriveDexUploads.NewFolder()
         Dim pm As New WELSAVO_PM_File
         Assert.True(pm.Parse(BriveDexUploads.PmUpload()))
         Dim csvPath = Path.Combine(folder, "pm.csv")
         pm.SaveAsCsv(csvPath)
-        Dim otdr As New WELSAVO_OTDR_File
-        Assert.True(otdr.Parse(BriveDexUploads.OtdrUpload()))
-        Dim sorPath = Path.Combine(folder, "trace.sor")
-        otdr.SaveAsTelcordiaFile(sorPath)
+        Dim sorPath = BriveDexUploads.WriteSor(folder, "trace.sor", BriveDexUploads.OtdrUpload())
 
         Dim tab As New Class_OTDR_LTS_Tab
         tab.SetFile(csvPath)
-        Dim row = CType(DefaultMain().Controls.Find("DataGridView_LTS", True).Single(), DataGridView).Rows(0)
+        Dim row = CType(Main.Controls.Find("DataGridView_LTS", True).Single(), DataGridView).Rows(0)
         Assert.Equal({"1550", "-12.34", "-9.24", "-3.1"}, row.Cells.Cast(Of DataGridViewCell).Take(4).Select(Function(c) CStr(c.Value)))
 
         Dim trace As New OTDR_Trace_Class(sorPath)

@@ -17,14 +17,9 @@ Public Class PrintTests
     ''' builds the OTDR object the report code reads.
     ''' </summary>
     Private Shared Function SorFile(name As String, Optional frequency As Integer = 19341, Optional folder As String = Nothing) As String
-        Dim upload As New WELSAVO_OTDR_File
-        Assert.True(upload.Parse(BriveDexUploads.OtdrUpload(frequency:=frequency)))
-        If folder Is Nothing Then folder = Path.Combine(Path.GetTempPath(), "print-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        upload.SaveAsTelcordiaFile(Path.Combine(folder, name))
-        If Not Main.Visible Then Main.Show()
+        Dim p = BriveDexUploads.WriteSor(If(folder, BriveDexUploads.NewFolder()), name, BriveDexUploads.OtdrUpload(frequency:=frequency))
         Main.ClearTraces()
-        Return Path.Combine(folder, name)
+        Return p
     End Function
 
     Private Shared Function Preview(report As clsPrintOTDRNew) As PreviewPageInfo()

@@ -12,13 +12,7 @@ Public Class TraceTabsTests
 
     ''' <summary>A 1550 nm trace in a fresh folder, loaded as the primary trace, in km.</summary>
     Private Shared Function Start() As String
-        Dim folder = Path.Combine(Path.GetTempPath(), "tabs-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Dim upload As New WELSAVO_OTDR_File
-        upload.Parse(BriveDexUploads.OtdrUpload())
-        Dim p = Path.Combine(folder, "fiber.sor")
-        upload.SaveAsTelcordiaFile(p)
-        If Not Main.Visible Then Main.Show()
+        Dim p = BriveDexUploads.WriteSor(BriveDexUploads.NewFolder(), "fiber.sor", BriveDexUploads.OtdrUpload())
         Main.ClearTraces()
         IxlaTra.My.MySettings.Default.Units = UoM.Unit.KILOMETERS
         IxlaTra.My.MySettings.Default.LossMode = "2Point"

@@ -12,16 +12,11 @@ Public Class TraceTests
 
     ''' <summary>A fresh folder with a 1550 nm and a 1310 nm trace; the main form shown, empty, in km.</summary>
     Private Shared Function Start() As String()
-        Dim folder = Path.Combine(Path.GetTempPath(), "traces-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
+        Dim folder = BriveDexUploads.NewFolder()
         Dim paths As New List(Of String)
         For Each f In {19341, 22885}
-            Dim upload As New WELSAVO_OTDR_File
-            upload.Parse(BriveDexUploads.OtdrUpload(frequency:=f))
-            paths.Add(Path.Combine(folder, f & ".sor"))
-            upload.SaveAsTelcordiaFile(paths.Last)
+            paths.Add(BriveDexUploads.WriteSor(folder, f & ".sor", BriveDexUploads.OtdrUpload(frequency:=f)))
         Next
-        If Not Main.Visible Then Main.Show()
         Main.ClearTraces()
         IxlaTra.My.MySettings.Default.Units = UoM.Unit.KILOMETERS
         IxlaTra.My.MySettings.Default.LossMode = "2Point"
