@@ -11,7 +11,12 @@ passed=0; failed=0; rc=0
 for file in tests/IxlaTra.Tests/*Tests.vb; do
   class=IxlaTra.Tests.$(basename "$file" .vb)
   log=$(mktemp)
-  HOME=$(mktemp -d) MONO_IOMAP=all xvfb-run -a mono "$runner" "$out/IxlaTra.Tests.dll" -noappdomain -parallel none -class "$class" > "$log" 2>&1 || rc=1
+  for try in 1 2; do
+    # A second try only when the class never reached its X server.
+    HOME=$(mktemp -d) MONO_IOMAP=all xvfb-run -a mono "$runner" "$out/IxlaTra.Tests.dll" -noappdomain -parallel none -class "$class" > "$log" 2>&1 && break
+    grep -q "Could not open display" "$log" || { rc=1; break; }
+    [ $try = 2 ] && rc=1
+  done
   grep -vE "xUnit.net Console Runner|Discover|Starting:|Finished:|TEST EXECUTION|Total:|X locale|^\s*$" "$log" || true
   line=$(grep -E "Total: [0-9]+" "$log" | tail -1)
   if [ -z "$line" ]; then echo "$class: the runner ended without a summary"; failed=$((failed + 1)); rc=1; continue; fi
