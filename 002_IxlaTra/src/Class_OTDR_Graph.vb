@@ -557,10 +557,10 @@ Public Class Class_OTDR_Graph
             Next
 
             If Not Moved Then
-                ' After the last event it wraps to the first one. The Try covers a trace with no
-                ' events.
+                ' After the last event it wraps to the first one (the Collection counts from 1). The
+                ' Try covers a trace with no events.
                 Try
-                    frmMain.MoveToIndex(PrimaryTrace.Events.Collection(0).Index)
+                    frmMain.MoveToIndex(PrimaryTrace.Events.Collection(1).Index)
                     Refresh()
                 Catch
                 End Try

@@ -42,7 +42,7 @@ Public Class frmAddEvent
         Dim trace As OTDR_Trace_Class = frmMain.OTDR.Graph.PrimaryTrace
         Dim distance As Double
         If trace Is Nothing OrElse Not Double.TryParse(Location.Text, distance) Then
-            MessageBox.Show(My.Resources.str_Add_Event, "Error", MessageBoxButtons.OK)
+            MessageBox.Show(My.Resources.str_Invalid_Entry_Detected, "Error", MessageBoxButtons.OK)
             Exit Sub
         End If
         ' The point list holds distances in the current unit, as the Location box does.
@@ -57,14 +57,6 @@ Public Class frmAddEvent
 
     Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
         Hide()
-    End Sub
-
-    Private Sub frmAddEvent_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        ' The default instance is shown again by the next Add Event, so closing only hides it.
-        If e.CloseReason = CloseReason.UserClosing Then
-            e.Cancel = True
-            Hide()
-        End If
     End Sub
 
 End Class

@@ -221,6 +221,14 @@ Partial Public Class frmMain
 
         ' The bounds are inclusive, and the box text is converted to a number before comparing.
         If (TSB_IOR_Box.Text >= 1 And TSB_IOR_Box.Text <= 2) Then
+            ' Both views are rebuilt below with only the primary trace, so the secondary is
+            ' unloaded first and its row goes back to black.
+            If OTDR.Graph.SecondaryTrace IsNot Nothing Then
+                For Each Item As ListViewItem In ListView_FileList.Items
+                    If Item.Name = OTDR.Graph.SecondaryTrace.FilePath Then Item.ForeColor = Color.Black
+                Next
+                UnloadTraceFromGraph(OTDR.Graph.SecondaryTrace)
+            End If
             OTDR.Graph.PrimaryTrace.IOR = TSB_IOR_Box.Text
             ' The trace is saved and reloaded before pass/fail and the tabs are recalculated, so
             ' they all read the reloaded trace.

@@ -3,10 +3,6 @@ Imports System.IO.Ports
 Partial Public Class frmMain
     Inherits Form
 
-    ''' <summary>
-    ''' This is the Windows virtual-key code for Print Screen.
-    ''' </summary>
-
 #Region "Enumerations and Collections"
 
     ''' <summary>

@@ -120,4 +120,31 @@ Public Class TraceTests
         Main.ChangeDistanceUnit(UoM.Unit.KILOFEET, UoM.Unit.KILOMETERS)
     End Sub
 
+    <Fact>
+    Public Sub IorWithTwoTracesKeepsOnlyThePrimarySoUnloadingAndUnitsStillWork()
+        Dim p = Start()
+        Main.LoadTelcordiaTraceFromPath(p(0))
+        Main.LoadTelcordiaTraceFromPath(p(1))
+        Main.TSB_IOR_Box.Text = "1.5"
+        GetType(frmMain).GetMethod("ChangeIOR", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, Nothing)
+        Dim g = Main.OTDR.Graph
+        Assert.Equal(1, g.LoadedTraces.Count)
+
+        Main.UnloadTraceFromGraph(g.PrimaryTrace)
+        Assert.Null(g.PrimaryTrace)
+        Main.ChangeDistanceUnit(UoM.Unit.KILOMETERS, UoM.Unit.KILOFEET)
+        Main.ChangeDistanceUnit(UoM.Unit.KILOFEET, UoM.Unit.KILOMETERS)
+    End Sub
+
+    <Fact>
+    Public Sub EnterPastTheLastEventWrapsToTheFirst()
+        Dim p = Start()
+        Main.LoadTelcordiaTraceFromPath(p(0))
+        Dim g = Main.OTDR.Graph
+        g.ActiveCursorIndex = 7000
+        g.OTDR_Graph_KeyDown(New KeyEventArgs(Keys.Enter))
+        ' The first item is the span that the loader puts before the splice at 2000.
+        Assert.Equal(30.0, g.Cursors(0).Index)
+    End Sub
+
 End Class
