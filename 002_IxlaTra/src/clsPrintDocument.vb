@@ -85,6 +85,15 @@ Public Class clsPrintOTDRNew
     End Sub
 
     Private Sub PrintDocument_PrintPage(sender As Object, e As PrintPageEventArgs) Handles PrintDocument.PrintPage
+        ' Mono's printer surface works in points and leaves DrawString's position and font size
+        ' unconverted, so a printed page is drawn in points scaled back to 1/100 inch. Mono reuses
+        ' one Graphics for every page.
+        If Type.GetType("Mono.Runtime") IsNot Nothing And Not PrintDocument.PrintController.IsPreview Then
+            e.Graphics.PageUnit = GraphicsUnit.Point
+            e.Graphics.ResetTransform()
+            e.Graphics.ScaleTransform(0.72F, 0.72F)
+        End If
+
         ' An empty list still yields one page, but nothing is drawn on it.
         If printVars.traceCollection.Count = 0 Then
             e.HasMorePages = False
