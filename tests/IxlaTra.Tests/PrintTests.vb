@@ -5,8 +5,9 @@ Imports System.IO
 ''' <summary>
 ''' The OTDR report that Print, Print Preview and Print Batch send out (clsPrintOTDRNew and the
 ''' OTDR_Print* sections of frmMain's default instance), rendered through a PreviewPrintController
-''' as Print Preview does, then the rules that move a section to the next page; last the report
-''' logo and the Help menu, with their dialogs answered from a timer.
+''' as Print Preview does and printed to the printer stand-in's PDF queue, then the rules that
+''' move a section to the next page; last the report logo and the Help menu, with their dialogs
+''' answered from a timer.
 ''' </summary>
 Public Class PrintTests
 
@@ -72,6 +73,38 @@ Public Class PrintTests
         Return seen
     End Function
 
+    ''' <summary>
+    ''' Prints the report to the "PDF" queue of the printer stand-in, as File > Print does, and
+    ''' returns the words of the PDF with their page numbers and boxes in points, as pdftotext
+    ''' -bbox gives them. cups-pdf writes the PDF into the PDF folder of the user's passwd home.
+    ''' </summary>
+    Private Shared Function PrintedWords(report As clsPrintOTDRNew) As List(Of (Page As Integer, Text As String, Left As Double, Top As Double, Right As Double))
+        Dim folder = Path.Combine(Run("sh", "-c ""getent passwd $(id -u) | cut -d: -f6""").Trim(), "PDF")
+        Dim before = If(Directory.Exists(folder), Directory.GetFiles(folder), {})
+        report.PrintDocument.PrinterSettings.PrinterName = "PDF"
+        report.PrintDocument.Print()
+        For i = 1 To 60
+            Threading.Thread.Sleep(500)
+            Dim pdf = If(Directory.Exists(folder), Directory.GetFiles(folder).Except(before).FirstOrDefault(), Nothing)
+            If pdf Is Nothing Then Continue For
+            ' A PDF that cups-pdf is still writing gives no words yet.
+            Dim words = Run("pdftotext", "-bbox """ & pdf & """ -").Split({"<page "}, StringSplitOptions.None).Skip(1).SelectMany(
+                Function(page, n) System.Text.RegularExpressions.Regex.Matches(page, "xMin=""([\d.]+)"" yMin=""([\d.]+)"" xMax=""([\d.]+)"" yMax=""[\d.]+"">([^<]*)<").Cast(Of System.Text.RegularExpressions.Match).
+                    Select(Function(m) (n + 1, m.Groups(4).Value, CDbl(m.Groups(1).Value), CDbl(m.Groups(2).Value), CDbl(m.Groups(3).Value)))).ToList()
+            If words.Count = 0 Then Continue For
+            File.Delete(pdf)
+            Return words
+        Next
+        Throw New TimeoutException("no PDF in " & folder)
+    End Function
+
+    Private Shared Function Run(file As String, arguments As String) As String
+        Dim p = Process.Start(New ProcessStartInfo(file, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim output = p.StandardOutput.ReadToEnd()
+        p.WaitForExit()
+        Return output
+    End Function
+
     <Fact>
     Public Sub PreviewOfThePrimaryTraceHoldsEverySectionAndTheGraphImage()
         Dim sor = SorFile("fiber.sor")
@@ -97,6 +130,31 @@ Public Class PrintTests
             Next
         Next
         Assert.True(red > 50, "red pixels in the graph box: " & red)
+    End Sub
+
+    <Fact>
+    Public Sub PrintedPageHasItsTextInTheCellsAndInsideTheMarginsAsThePreview()
+        Dim sor = SorFile("fiber.sor")
+        Assert.True(Main.LoadTelcordiaTraceFromPath(sor))
+        Dim report = New clsPrintOTDRNew(sor)
+        Dim margins As Rectangle
+        AddHandler report.PrintDocument.PrintPage, Sub(sender, e) margins = e.MarginBounds
+        Dim words = PrintedWords(report)
+
+        ' 1/100 inch is 0.72 points. The first row of General Information spans 50 to 50 +
+        ' cellHeight below the top margin.
+        Dim company = words.First(Function(w) w.Text = "Company")
+        Assert.InRange(company.Left, margins.Left * 0.72, (margins.Left + 20) * 0.72)
+        Assert.InRange(company.Top, (margins.Top + 50) * 0.72, (margins.Top + 50 + report.printVars.cellHeight) * 0.72)
+        ' The title line, above the top margin, holds the title and the Fail mark of the sample's
+        ' connector, all left of the right margin.
+        Dim titleLine = words.Where(Function(w) w.Page = 1 And w.Top < margins.Top * 0.72).ToList()
+        Assert.Contains("Fail", titleLine.Select(Function(w) w.Text))
+        Assert.All(titleLine, Sub(w) Assert.True(w.Right < margins.Right * 0.72, w.Text & " ends at " & w.Right))
+        ' The footer of page 2 sits where that of page 1 does.
+        Dim footers = words.Where(Function(w) w.Text = "Page:").ToList()
+        Assert.Equal(2, footers.Count)
+        Assert.Equal(footers(0).Top, footers(1).Top, 1)
     End Sub
 
     <Fact>
