@@ -1,39 +1,37 @@
+Imports System.IO
+Imports System.Windows.Forms
+
 ''' <summary>
-''' frmMain's InitializeComponent nests and binds the controls the start and its handlers rely on:
-''' the lists and Tab_Control in SplitContainer1, the OTDR page's graph and sub-tabs, the context
-''' menus, the connection timer that nothing else starts, and KeyPreview for the d-b-g sequence.
+''' The start: frmMain's default instance shown as the program shows it, so frmMain_Load runs on
+''' a first run's settings (Documents is $HOME under Mono).
 ''' </summary>
 Public Class StartTests
 
     <Fact>
-    Public Sub MainFormHoldsTheControlsWhereTheCodeLooksForThem()
-        Using main As New frmMain
-            Dim find = Function(name As String) main.Controls.Find(name, True).Single()
-            Dim fileList = CType(find("ListView_FileList"), System.Windows.Forms.ListView)
-            Dim eventList = CType(find("ListView_EventList"), System.Windows.Forms.ListView)
-            Dim split1 = CType(find("SplitContainer1"), System.Windows.Forms.SplitContainer)
+    Public Sub LoadListsTheWorkingFolderKeepsOnlyTheOtdrPageAndBuildsTheMenus()
+        Dim folder = Path.Combine(FileIO.SpecialDirectories.MyDocuments, "PriteNor v2", "Downloads")
+        Directory.CreateDirectory(Path.Combine(folder, "Site B"))
+        BriveDexUploads.WriteSor(folder, "fiber.sor", BriveDexUploads.OtdrUpload())
 
-            Assert.Same(split1.Panel1, fileList.Parent)
-            Assert.Same(split1.Panel1, find("ListView_ProjectList").Parent)
-            Assert.Same(split1.Panel2, find("Tab_Control").Parent)
-            Assert.Equal({"OTDR_Tab_Page", "OSA_Tab_Page", "TLS_Tab_Page", "LTS_Tab_Page"},
-                         CType(find("Tab_Control"), System.Windows.Forms.TabControl).TabPages.Cast(Of System.Windows.Forms.TabPage).Select(Function(p) p.Name))
-            Assert.True(find("OTDR_Tab_Page").Contains(find("OTDR_Graph")))
-            Assert.True(find("OTDR_Tab_Page").Contains(find("TabControl2")))
-            Assert.Same(find("Tab_EventTable"), eventList.Parent)
+        Dim form = Main
+        Dim until = Now.AddSeconds(20)
+        Do While form.BackgroundWorker_UpdateFileList.IsBusy And Now < until
+            Application.DoEvents()
+        Loop
 
-            Assert.Equal(System.Windows.Forms.View.Details, fileList.View)
-            Assert.Equal(6, fileList.Columns.Count)
-            Assert.Equal(8, eventList.Columns.Count)
-            Assert.Equal("FileList_ContextMenuStrip", fileList.ContextMenuStrip.Name)
-            Assert.Equal("EventContextMenu", eventList.ContextMenuStrip.Name)
-            Assert.Equal("ContextMenuStrip_FileListDirectoryTextBox", find("TextBox_FileListDirectory").ContextMenuStrip.Name)
+        Assert.Equal(folder, form.TextBox_FileListDirectory.Text.TrimEnd("\"c, "/"c).Replace("\", "/"))
+        Assert.Equal({"fiber.sor"}, form.ListView_FileList.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+        Assert.Equal({"[BACK]", "Site B"}, form.ListView_ProjectList.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+        Assert.Equal({"OTDR_Tab_Page"}, form.Tab_Control.TabPages.Cast(Of TabPage).Select(Function(p) p.Name))
 
-            Dim timer = CType(GetType(frmMain).GetProperty("ConnectionManagerTimer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(main), System.Windows.Forms.Timer)
-            Assert.True(timer.Enabled)
-            Assert.Equal(10, timer.Interval)
-            Assert.True(main.KeyPreview)
-        End Using
+        ' OTDR_DrawMenuBar's menus; Settings, Tools, File Transfer and the simulator stay out.
+        Dim shown = Function(items As ToolStripItemCollection) items.Cast(Of ToolStripItem).Where(Function(i) TypeOf i IsNot ToolStripSeparator).ToArray()
+        Assert.Equal({"File", "Edit", "Features", "Help"}, shown(form.MainMenu.Items).Select(Function(i) i.Text))
+        Assert.Equal({"Open Folder", "Print", "Print Preview", "Print Batch", "Export CSV", "Exit"}, shown(form.Menu_File.DropDownItems).Select(Function(i) i.Text))
+        Assert.Equal({form.Menu_Edit_SetLaunch, form.Menu_Edit_SetReceive, form.Menu_Edit_SetLaunchReceive, form.Menu_Edit_SetTestStandard_Primary,
+                      form.Menu_Edit_SetTestStandard_Selection, form.Menu_Edit_SetTestStandard_Folder}, shown(form.Menu_Edit.DropDownItems))
+        Assert.Equal({form.Menu_Features_MacroBend, form.Menu_Features_Bidirectional, form.Menu_Features_ReportLogo, form.Menu_Features_ClearReportLogo}, shown(form.Menu_Features.DropDownItems))
+        Assert.Equal({form.Menu_Help_Help, form.Menu_Help_About}, shown(form.Menu_Help.DropDownItems))
     End Sub
 
 End Class
