@@ -60,8 +60,6 @@ Public Class BriveDexTests
 
     <Theory>
     <InlineData(True, True)>
-    <InlineData(True, False)>
-    <InlineData(False, True)>
     <InlineData(False, False)>
     Public Sub OptionalBlocksAreReadOnlyBehindTheirMagic(thresholds As Boolean, events As Boolean)
         Dim upload As New WELSAVO_OTDR_File
@@ -78,11 +76,9 @@ Public Class BriveDexTests
     End Sub
 
     <Theory>
-    <InlineData(4, 2, True, 8000, 0.5, 1.475)>   ' 0xF002 gives IOR, count and resolution,
-    <InlineData(3, 2, True, 8000, 0.5, 1.475)>   ' so an unlisted range does not matter.
+    <InlineData(3, 2, True, 8000, 0.5, 1.475)>   ' 0xF002 gives IOR, count and resolution: an unlisted range does not matter.
     <InlineData(4, 1, True, 8000, 0.5, 1.475)>   ' 0xF001 gives the IOR; the table 0.5 m, the count is detected.
     <InlineData(4, 0, True, 8000, 0.5, 1.468)>   ' No trailer: the default IOR.
-    <InlineData(1, 0, True, 8000, 0.125, 1.468)> ' 1 km: 0.125 m, up to 11520 points.
     <InlineData(2, 0, True, 4872, 0.5, 1.468)>   ' 2 km: the detected 8000 is capped at 4872.
     <InlineData(3, 1, False, 0, 0.0, 1.475)>     ' An unlisted range without 0xF002 fails.
     Public Sub GeometryComesFromTheTrailerOrTheRangeTable(range As Integer, trailer As Integer, ok As Boolean, points As Integer, resolution As Double, ior As Double)

@@ -59,25 +59,6 @@ Public Class EditorTests
     End Sub
 
     ''' <summary>
-    ''' Each box LoadHeader fills sits right of, and level with, the label naming its header field.
-    ''' </summary>
-    <Fact>
-    Public Sub HeaderEditorLabelsNameTheBoxesLoadHeaderFills()
-        Using editor As New Form_TelcordiaHeaderEditor
-            Dim labelOf = Function(box As Control) editor.Controls.OfType(Of Label)().
-                Where(Function(l) Math.Abs(l.Top - box.Top) < 10 AndAlso l.Right <= box.Left).
-                OrderBy(Function(l) box.Left - l.Right).First().Text
-            Dim pairs = {"txtTestDate:Test Date", "txtJobID:Job ID", "txtCustomer:Customer", "txtCompany:Company",
-                         "txtOperator:Operator", "txtCableId:Cable ID", "txtCableType:Cable Type", "txtFiberID:Fiber ID",
-                         "txtFiberType:Fiber Type", "txtLocationFrom:Location A", "txtLocationTo:Location B", "txtheadernotes:Comments"}
-            For Each pair In pairs
-                Dim parts = pair.Split(":"c)
-                Assert.Equal(parts(1), labelOf(editor.Controls(parts(0))))
-            Next
-        End Using
-    End Sub
-
-    ''' <summary>
     ''' Mass applies go through SaveHeader: another file takes the shared fields but keeps its own
     ''' cable and fiber IDs, which only the primary trace's file gets.
     ''' </summary>

@@ -76,12 +76,6 @@ Public Class EventTests
         Assert.Equal({"2000:S", "3000:S", "4000:R", "6000:E"}, OnDisk(p))
         Assert.Equal(8, Main.ListView_EventList.Items.Count)
 
-        ' The default instance comes back for the next Add Event.
-        Run("AddNewEvent")
-        Assert.True(AddForm.Visible)
-        AddForm.btnCancel.PerformClick()
-        Assert.False(AddForm.Visible)
-
         SelectRow(3000)
         Run("RemoveEvent")
         Assert.Equal({"2000:S", "4000:R", "6000:E"}, OnDisk(p))

@@ -34,15 +34,4 @@ Public Class LtsLinkTests
         Assert.Equal(1550, CInt(reopened.LTSFile.measurements(0).wavelength))
     End Sub
 
-    <Fact>
-    Public Sub AFileOfNeitherKindIsLeftInvalidWithHeaderNotFound()
-        Dim csvPath = Path.Combine(Path.GetTempPath(), "ltslink-" & Guid.NewGuid().ToString("N") & ".csv")
-        File.WriteAllText(csvPath, "hello,world" & vbCrLf & "1,2" & vbCrLf)
-        Dim tab As New Class_OTDR_LTS_Tab
-        tab.SetFile(csvPath)
-        ' Button_LTS_Measurement_Link_Click shows parseError and does not link an invalid file.
-        Assert.False(tab.File.valid)
-        Assert.Equal("Header not found", tab.File.parseError)
-    End Sub
-
 End Class

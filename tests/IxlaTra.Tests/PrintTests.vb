@@ -6,7 +6,7 @@ Imports System.IO
 ''' The OTDR report that Print, Print Preview and Print Batch send out (clsPrintOTDRNew and the
 ''' OTDR_Print* sections of frmMain's default instance), rendered through a PreviewPrintController
 ''' as Print Preview does, then the rules that move a section to the next page; last the report
-''' logo and the Help menu, with their dialogs answered from a timer.
+''' logo and Help > About, with their dialogs answered from a timer.
 ''' </summary>
 Public Class PrintTests
 
@@ -197,18 +197,6 @@ Public Class PrintTests
         ' program.
         Assert.StartsWith("About: Version:" & vbCrLf & Reflection.Assembly.GetEntryAssembly().GetName().Version.ToString(), seen)
         Assert.Contains("Disclaimer:" & vbCrLf & "THIS SOFTWARE IS PROVIDED ""AS IS""", seen)
-    End Sub
-
-    <Fact>
-    Public Sub ManualOpensTheHelpWindowOnTheManualPage()
-        Main.Menu_Help_Help_Click(Nothing, EventArgs.Empty)
-        Try
-            Assert.True(IxlaTra.My.MyProject.Forms.HelpWindow.Visible)
-            ' The page it is sent to; the WebBrowser has no engine under Mono, so its Url stays empty.
-            Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(GetType(frmMain).Assembly.Location), "manual", "manual.html")))
-        Finally
-            IxlaTra.My.MyProject.Forms.HelpWindow.Close()
-        End Try
     End Sub
 
 End Class

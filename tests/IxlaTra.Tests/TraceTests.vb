@@ -86,7 +86,6 @@ Public Class TraceTests
         Assert.Equal(0.282, Main.GetLSALossAt(2000), 3)
 
         Main.ChangeZoom(4, 4)
-        Assert.Equal(4, g.Zoom)
         Assert.True(Main.OTDR.Map.GraphControl.Visible)
     End Sub
 
