@@ -6,7 +6,7 @@ Imports System.IO
 ''' The OTDR report that Print, Print Preview and Print Batch send out (clsPrintOTDRNew and the
 ''' OTDR_Print* sections of frmMain's default instance), rendered through a PreviewPrintController
 ''' as Print Preview does, then the rules that move a section to the next page; last the report
-''' logo and Help > About, with their dialogs answered from a timer.
+''' logo, Help > About and File > Export CSV, with their dialogs answered from a timer.
 ''' </summary>
 Public Class PrintTests
 
@@ -197,6 +197,31 @@ Public Class PrintTests
         ' program.
         Assert.StartsWith("About: Version:" & vbCrLf & Reflection.Assembly.GetEntryAssembly().GetName().Version.ToString(), seen)
         Assert.Contains("Disclaimer:" & vbCrLf & "THIS SOFTWARE IS PROVIDED ""AS IS""", seen)
+    End Sub
+
+    ''' <summary>
+    ''' File > Export CSV writes one "distance,level" line per point of the primary trace, from
+    ''' the first point to the last; with no trace loaded it warns and writes nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportCsvWritesEveryPointOfThePrimaryTraceOrWarnsWithoutOne()
+        Dim sor = SorFile("fiber.sor")
+        Dim csv = Path.ChangeExtension(sor, ".csv")
+        Dim export = Sub() Main.Menu_File_Export_CSV(Nothing, EventArgs.Empty)
+        Assert.Equal({"Warning: No file selected..."}, Answer(export, csv))
+        Assert.False(File.Exists(csv))
+
+        Assert.True(Main.LoadTelcordiaTraceFromPath(sor))
+        Answer(export, csv)
+        Dim lines = File.ReadAllLines(csv)
+        Dim trace As New OTDR_Trace_Class(sor)
+        Assert.True(trace.Load())
+        Assert.Equal(BriveDexUploads.SamplePoints, lines.Length)
+        For Each i In {0, 2000, BriveDexUploads.SamplePoints - 1}
+            Dim p = trace.ZedGraph.PointList(i)
+            Assert.Equal(p.X.ToString("f4") & "," & p.Y.ToString("f3"), lines(i))
+        Next
+        Assert.StartsWith("1.0162,", lines(2000))
     End Sub
 
 End Class
