@@ -5,7 +5,8 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' The file list's scan (BackgroundWorker_UpdateFileList's DoWork and RunWorkerCompleted) on a
-''' folder of .sor files, its column sort, and the sub-folder list's comparer.
+''' folder of .sor files, its column sort, the sub-folder list's comparer, moving into a
+''' sub-folder and back up, and Select Columns, the last two through frmMain's default instance.
 ''' </summary>
 Public Class FileListTests
 
@@ -54,6 +55,76 @@ Public Class FileListTests
                      New ListViewItem("[BACK]"), New ListViewItem({"Beta", "11", "01/02/2023"})}
         Array.Sort(items, New frmMain.ProjectListComparer(column, order))
         Assert.Equal(expected, String.Join(",", items.Select(Function(i) i.Text)))
+    End Sub
+
+    ''' <summary>Waits for the file list scan that FileList_Refresh starts, as the message loop would.</summary>
+    Private Shared Sub Listed()
+        Dim until = Now.AddSeconds(20)
+        Do While Main.BackgroundWorker_UpdateFileList.IsBusy And Now < until
+            Application.DoEvents()
+        Loop
+    End Sub
+
+    Private Shared Function Names(list As ListView) As String()
+        Return list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub DoubleClickOnASubFolderListsItAndBackGoesUp()
+        Dim folder = BriveDexUploads.NewFolder()
+        Dim site = Path.Combine(folder, "Site B")
+        BriveDexUploads.WriteSor(folder, "a.sor", BriveDexUploads.OtdrUpload())
+        BriveDexUploads.WriteSor(site, "b.sor", BriveDexUploads.OtdrUpload())
+        Listed() ' frmMain_Load's own listing first: it sets the folder of a first run.
+        IxlaTra.My.MySettings.Default.FileDirectory = folder
+        Main.FileList_Refresh()
+        Listed()
+        Dim doubleClick = Sub(row As String)
+                              Main.ListView_ProjectList.SelectedItems.Clear()
+                              Main.ListView_ProjectList.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = row).Selected = True
+                              GetType(frmMain).GetMethod("ListView_ProjectList_MouseDoubleClick", Hidden).Invoke(Main, {Nothing, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)})
+                              Listed()
+                          End Sub
+
+        doubleClick("Site B")
+        Assert.Equal(site, IxlaTra.My.MySettings.Default.FileDirectory)
+        Assert.Equal({"b.sor"}, Names(Main.ListView_FileList))
+        Assert.Equal({"[BACK]"}, Names(Main.ListView_ProjectList))
+
+        doubleClick("[BACK]")
+        Assert.Equal(folder, IxlaTra.My.MySettings.Default.FileDirectory)
+        Assert.Equal({"a.sor"}, Names(Main.ListView_FileList))
+        Assert.Equal({"[BACK]", "Site B"}, Names(Main.ListView_ProjectList))
+    End Sub
+
+    ''' <summary>
+    ''' The file list's Select Columns: Save keeps the ticks in the settings, where the dialog
+    ''' finds them again, and the list it refreshes gives the unticked columns no width.
+    ''' </summary>
+    <Fact>
+    Public Sub SelectColumnsSaveHidesTheUntickedColumnsAndKeepsTheChoice()
+        Dim folder = BriveDexUploads.NewFolder()
+        BriveDexUploads.WriteSor(folder, "a.sor", BriveDexUploads.OtdrUpload())
+        Listed()
+        IxlaTra.My.MySettings.Default.FileDirectory = folder
+        Dim selectColumns = Sub() GetType(frmMain).GetMethod("SelectColumnsToolStripMenuItem_Click", Hidden).Invoke(Main, {Nothing, EventArgs.Empty})
+        selectColumns()
+        Dim dialog = IxlaTra.My.MyProject.Forms.File_List_Column_Select
+        dialog.CheckBox_FileListColumnSelect_Range.Checked = False
+        dialog.CheckBox_FileListColumnSelect_Pass.Checked = False
+        dialog.Button_FileListColumnSelect_Save.PerformClick()
+        Listed()
+
+        Assert.Equal({"a.sor"}, Names(Main.ListView_FileList))
+        Dim shown = Main.ListView_FileList.Columns.Cast(Of ColumnHeader).Select(Function(c) c.Width > 0)
+        Assert.Equal({True, True, False, True, True, False}, shown)
+        Dim s = IxlaTra.My.MySettings.Default
+        Assert.Equal({True, False, True, True, False}, {s.ColumnEnabled_Date, s.ColumnEnabled_Range, s.ColumnEnabled_Wavelength, s.ColumnEnabled_PulseWidth, s.ColumnEnabled_Pass})
+        selectColumns()
+        dialog = IxlaTra.My.MyProject.Forms.File_List_Column_Select
+        Assert.False(dialog.CheckBox_FileListColumnSelect_Range.Checked)
+        Assert.True(dialog.CheckBox_FileListColumnSelect_Wavelength.Checked)
+        dialog.Close()
     End Sub
 
 End Class
