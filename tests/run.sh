@@ -11,9 +11,11 @@ passed=0; failed=0; rc=0
 for file in tests/IxlaTra.Tests/*Tests.vb; do
   class=IxlaTra.Tests.$(basename "$file" .vb)
   log=$(mktemp)
+  # A fresh HOME; its .mono/config lets Mono's SerialPort open the instrument's pseudo-terminal.
+  home=$(mktemp -d); mkdir -p "$home/.mono"; cp stubs/Instrument/mono-pty.config "$home/.mono/config"
   for try in 1 2; do
     # A second try only when the class never reached its X server.
-    HOME=$(mktemp -d) MONO_IOMAP=all xvfb-run -a mono "$runner" "$out/IxlaTra.Tests.dll" -noappdomain -parallel none -class "$class" > "$log" 2>&1 && break
+    HOME="$home" MONO_IOMAP=all xvfb-run -a mono "$runner" "$out/IxlaTra.Tests.dll" -noappdomain -parallel none -class "$class" > "$log" 2>&1 && break
     grep -q "Could not open display" "$log" || { rc=1; break; }
     [ $try = 2 ] && rc=1
   done

@@ -4,7 +4,8 @@ Imports System.Text
 
 ''' <summary>
 ''' The serial link as FindCommands and its handlers take it: frames are put into the form's
-''' SerialPortData buffer as GetNewBytes would, and FindCommands is called.
+''' SerialPortData buffer as GetNewBytes would, and FindCommands is called; then the link's start
+''' through ConnectionManager with the instrument stand-in on a pseudo-terminal.
 ''' </summary>
 Public Class SerialLinkTests
 
@@ -73,10 +74,47 @@ Public Class SerialLinkTests
         Assert.Equal(New Byte() {6, 7}, File.ReadAllBytes(Path.Combine(Folder, "T2.sor")))
     End Sub
 
+    ''' <summary>
+    ''' The link's start as the program joins it: AfterMainLoad_Handle notes the ports there are,
+    ''' the instrument stand-in comes up on a new one (a pseudo-terminal pair from socat), and the
+    ''' timer's tick starts ConnectionManager, which takes the advertised baud byte, sends the
+    ''' identify request and reads the model and version into the connected state.
+    ''' </summary>
     <Fact>
-    Public Sub AdvertisedBaudByteGivesTheLinkSpeed()
-        Assert.Equal(115741, Form.BRRToBaudRate(107))
-        Assert.Equal(500000, Form.BRRToBaudRate(24))
+    Public Sub NewPortIsIdentifiedAtItsAdvertisedSpeedAndConnected()
+        Dim form = Main
+        form.AfterMainLoad_Handle(Nothing, EventArgs.Empty)
+        Dim port = Enumerable.Range(20, 80).Select(Function(n) "/dev/ttyUSB" & n).First(Function(p) Not File.Exists(p))
+        Dim far = Path.Combine(Folder, "instrument")
+        Dim root = Path.Combine(Path.GetDirectoryName(GetType(SerialLinkTests).Assembly.Location), "..", "..", "..", "..", "..")
+        Dim socat = Process.Start("socat", $"pty,raw,echo=0,link={port} pty,raw,echo=0,link={far}")
+        Dim instrument As Process = Nothing
+        Try
+            Dim until = Now.AddSeconds(5)
+            Do Until File.Exists(port) And File.Exists(far) Or Now > until
+                Threading.Thread.Sleep(50)
+            Loop
+            instrument = Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(root, "stubs", "Instrument", "bin", "Release", "net48", "Instrument.exe")}"" -port {far} -brr 107 -model 12 -version 4660") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+
+            form.ConnectionManagerTimerTick(Nothing, EventArgs.Empty)
+            Dim state = Function() CType(GetType(frmMain).GetField("Connection", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), ConnectionStruct)
+            until = Now.AddSeconds(20)
+            Do Until state().Connected Or Now > until
+                Windows.Forms.Application.DoEvents()
+            Loop
+
+            Assert.True(state().Connected)
+            Assert.Equal(port, state().PortName)
+            Assert.Equal(115741, state().BaudRate)
+            Assert.Equal("WELSAVO OVR Bobcat II (OTDR)", state().InstrumentModel)
+            Assert.Equal(&H1234 + &H100000, state().InstrumentVersion)
+            Assert.EndsWith("v1.5.32.36", form.TSB_ConnectionStatus.ToolTipText)
+        Finally
+            form.ConnectionManagerThread?.Abort()
+            If instrument IsNot Nothing AndAlso Not instrument.HasExited Then instrument.Kill()
+            If Not socat.HasExited Then socat.Kill()
+            File.Delete(port) ' socat, killed, leaves its link behind.
+        End Try
     End Sub
 
     <Fact>
