@@ -47,9 +47,9 @@ Public Class TraceTabsTests
         Using b As New Bitmap(160, 120)
             b.Save(bmp, Imaging.ImageFormat.Bmp)
         End Using
-        ' What a left click on the first picture does once the file dialog returns the file.
-        Main.OTDR.ScopeTab.SetImage(bmp)
-        Main.OTDR.Graph.PrimaryTrace.ScopeImage = Main.OTDR.ScopeTab.ScopeImage.Image
+        ' A left click on the first picture, its file dialog answered with the bitmap.
+        Dim click = GetType(frmMain).GetMethod("PictureBox_Scope_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Answer(Sub() click.Invoke(Main, {Main.PictureBox_Scope, New MouseEventArgs(MouseButtons.Left, 1, 10, 10, 0)}), bmp)
         Main.UnloadTraceFromGraph(Main.OTDR.Graph.PrimaryTrace)
 
         Dim saved As New OTDR_Trace_Class(p)
