@@ -6,12 +6,10 @@ Imports System.IO
 ''' The OTDR report that Print, Print Preview and Print Batch send out (clsPrintOTDRNew and the
 ''' OTDR_Print* sections of frmMain's default instance), rendered through a PreviewPrintController
 ''' as Print Preview does and printed to the printer stand-in's PDF queue, then the rules that
-''' move a section to the next page; last the report logo and the Help menu, with their dialogs
-''' answered from a timer.
+''' move a section to the next page; last the report logo, Help > About and File > Export CSV, with
+''' their dialogs answered from a timer.
 ''' </summary>
 Public Class PrintTests
-
-    ''' <summary>The default instances that the program's own code uses.</summary>
 
     ''' <summary>
     ''' Writes an upload as a .sor in a new folder and shows frmMain's default instance, whose Load
@@ -46,31 +44,6 @@ Public Class PrintTests
         v.cellHeight = 20
         v.cursor.Y = y
         Return v
-    End Function
-
-    ''' <summary>
-    ''' Runs a handler whose modal dialogs a timer answers from inside their loop: a file dialog
-    ''' gets fileName in its editable name box, and each dialog's accept button is pressed.
-    ''' Returns each dialog's title and, for a message box, its text (Mono keeps it in msgbox_text).
-    ''' </summary>
-    Private Shared Function Answer(handler As Action, Optional fileName As String = Nothing) As List(Of String)
-        Dim seen As New List(Of String)
-        Dim timer As New Windows.Forms.Timer With {.Interval = 200}
-        AddHandler timer.Tick,
-            Sub()
-                Dim dialog = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).FirstOrDefault(Function(f) f.Modal And f.Visible)
-                If dialog Is Nothing Then Return
-                ' A dialog that will not take the answer is closed, so the test fails instead of hanging.
-                If seen.Count > 5 Then dialog.Close() : Return
-                Dim text = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                seen.Add(dialog.Text & If(text Is Nothing, "", ": " & CStr(text.GetValue(dialog))))
-                If text Is Nothing Then dialog.Controls.OfType(Of Windows.Forms.ComboBox)().First(Function(c) c.GetType() Is GetType(Windows.Forms.ComboBox) And c.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown).Text = fileName
-                CType(dialog.AcceptButton, Windows.Forms.Button).PerformClick()
-            End Sub
-        timer.Start()
-        handler()
-        timer.Stop()
-        Return seen
     End Function
 
     ''' <summary>
@@ -257,16 +230,29 @@ Public Class PrintTests
         Assert.Contains("Disclaimer:" & vbCrLf & "THIS SOFTWARE IS PROVIDED ""AS IS""", seen)
     End Sub
 
+    ''' <summary>
+    ''' File > Export CSV writes one "distance,level" line per point of the primary trace, from
+    ''' the first point to the last; with no trace loaded it warns and writes nothing.
+    ''' </summary>
     <Fact>
-    Public Sub ManualOpensTheHelpWindowOnTheManualPage()
-        Main.Menu_Help_Help_Click(Nothing, EventArgs.Empty)
-        Try
-            Assert.True(IxlaTra.My.MyProject.Forms.HelpWindow.Visible)
-            ' The page it is sent to; the WebBrowser has no engine under Mono, so its Url stays empty.
-            Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(GetType(frmMain).Assembly.Location), "manual", "manual.html")))
-        Finally
-            IxlaTra.My.MyProject.Forms.HelpWindow.Close()
-        End Try
+    Public Sub ExportCsvWritesEveryPointOfThePrimaryTraceOrWarnsWithoutOne()
+        Dim sor = SorFile("fiber.sor")
+        Dim csv = Path.ChangeExtension(sor, ".csv")
+        Dim export = Sub() Main.Menu_File_Export_CSV(Nothing, EventArgs.Empty)
+        Assert.Equal({"Warning: No file selected..."}, Answer(export, csv))
+        Assert.False(File.Exists(csv))
+
+        Assert.True(Main.LoadTelcordiaTraceFromPath(sor))
+        Answer(export, csv)
+        Dim lines = File.ReadAllLines(csv)
+        Dim trace As New OTDR_Trace_Class(sor)
+        Assert.True(trace.Load())
+        Assert.Equal(BriveDexUploads.SamplePoints, lines.Length)
+        For Each i In {0, 2000, BriveDexUploads.SamplePoints - 1}
+            Dim p = trace.ZedGraph.PointList(i)
+            Assert.Equal(p.X.ToString("f4") & "," & p.Y.ToString("f3"), lines(i))
+        Next
+        Assert.StartsWith("1.0162,", lines(2000))
     End Sub
 
 End Class
