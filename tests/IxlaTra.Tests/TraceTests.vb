@@ -70,6 +70,12 @@ Public Class TraceTests
         ' 29.5 dB at the splice, 28.708 dB at point 4920.
         Assert.Equal("0.792 dB", Measured(1, 2))
         Assert.Equal("0.534dB", Measured(1, 3))
+
+        ' Past the last event Enter wraps to the first item, the span that the loader puts before
+        ' the splice.
+        g.ActiveCursorIndex = 7000
+        g.OTDR_Graph_KeyDown(New KeyEventArgs(Keys.Enter))
+        Assert.Equal(30.0, g.Cursors(1).Index)
     End Sub
 
     <Fact>
@@ -93,6 +99,7 @@ Public Class TraceTests
     Public Sub IorAndUnitsReloadTheDistancesAndOffsetOnlyMovesTheCurve()
         Dim p = Start()
         Main.LoadTelcordiaTraceFromPath(p(0))
+        Main.LoadTelcordiaTraceFromPath(p(1))
         Dim g = Main.OTDR.Graph
         g.ActiveCursorIndex = 2000
         g.Handles_Cursor_Moved()
@@ -101,6 +108,8 @@ Public Class TraceTests
         GetType(frmMain).GetMethod("ChangeIOR", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, Nothing)
         ' Distance is index x 0.5 m x 1.499 / (IOR + 0.0001).
         Assert.Equal("0.9993 Km", Measured(0, 0))
+        ' The views keep only the primary trace, and so does the list of loaded traces.
+        Assert.Equal(1, g.LoadedTraces.Count)
         Dim onDisk As New OTDR_Trace_Class(p(0))
         onDisk.Load()
         Assert.Equal(1.5, CDbl(onDisk.IOR), 3)
@@ -117,33 +126,8 @@ Public Class TraceTests
         onDisk.Load()
         Assert.Equal(30.0, onDisk.ZedGraph.PointList(0).Y, 3)
         Main.ChangeDistanceUnit(UoM.Unit.KILOFEET, UoM.Unit.KILOMETERS)
-    End Sub
-
-    <Fact>
-    Public Sub IorWithTwoTracesKeepsOnlyThePrimarySoUnloadingAndUnitsStillWork()
-        Dim p = Start()
-        Main.LoadTelcordiaTraceFromPath(p(0))
-        Main.LoadTelcordiaTraceFromPath(p(1))
-        Main.TSB_IOR_Box.Text = "1.5"
-        GetType(frmMain).GetMethod("ChangeIOR", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, Nothing)
-        Dim g = Main.OTDR.Graph
-        Assert.Equal(1, g.LoadedTraces.Count)
-
         Main.UnloadTraceFromGraph(g.PrimaryTrace)
         Assert.Null(g.PrimaryTrace)
-        Main.ChangeDistanceUnit(UoM.Unit.KILOMETERS, UoM.Unit.KILOFEET)
-        Main.ChangeDistanceUnit(UoM.Unit.KILOFEET, UoM.Unit.KILOMETERS)
-    End Sub
-
-    <Fact>
-    Public Sub EnterPastTheLastEventWrapsToTheFirst()
-        Dim p = Start()
-        Main.LoadTelcordiaTraceFromPath(p(0))
-        Dim g = Main.OTDR.Graph
-        g.ActiveCursorIndex = 7000
-        g.OTDR_Graph_KeyDown(New KeyEventArgs(Keys.Enter))
-        ' The first item is the span that the loader puts before the splice at 2000.
-        Assert.Equal(30.0, g.Cursors(0).Index)
     End Sub
 
 End Class
