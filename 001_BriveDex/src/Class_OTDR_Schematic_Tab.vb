@@ -4,11 +4,11 @@ Public Class Class_OTDR_Schematic_Tab
     Public drawAreaHeight As Integer = 100000
     Public Sub Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs)    'Paint the whole tab.  First, detect a size change.  If so, then recalc the layout.
         ' The stored size starts at 100000 so the first paint almost always counts as a size
-        ' change and builds the layout. Because the size comes from the clip bounds, a repaint of
-        ' only part of the tab also counts as a change and rebuilds the layout.
-        If Not (drawAreaWidth = e.Graphics.VisibleClipBounds.Width) Or (Not drawAreaHeight = e.Graphics.VisibleClipBounds.Height) Then
-            drawAreaWidth = e.Graphics.VisibleClipBounds.Width
-            drawAreaHeight = e.Graphics.VisibleClipBounds.Height
+        ' change and builds the layout. The size comes from the tab's client area, so a repaint of
+        ' only part of the tab does not rebuild the layout.
+        If Not (drawAreaWidth = frmMain.Tab_Schematic.ClientSize.Width) Or (Not drawAreaHeight = frmMain.Tab_Schematic.ClientSize.Height) Then
+            drawAreaWidth = frmMain.Tab_Schematic.ClientSize.Width
+            drawAreaHeight = frmMain.Tab_Schematic.ClientSize.Height
             ' The wrap test in CreateFromTrace reads drawAreaWidth, so the new size must be stored
             ' before this call.
             CreateFromTrace(frmMain.OTDR.Graph.PrimaryTrace, 20, 20)
@@ -36,6 +36,9 @@ Public Class Class_OTDR_Schematic_Tab
         Dim blockHeight As Object = 50
         ' Items are cleared before the null check, so a missing trace leaves an empty schematic
         ' with no summary block.
+        For Each oldItem As SchematicItem In items
+            If oldItem.font IsNot Nothing Then oldItem.font.Dispose()
+        Next
         items.Clear()
         If t Is Nothing Then Exit Sub
         For Each e As OTDR_Event_Class In t.Events.Collection                           'Generate a block for each logical event.
