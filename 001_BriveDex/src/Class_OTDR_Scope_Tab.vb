@@ -8,7 +8,7 @@ Public Class Class_OTDR_Scope_Tab
     Public ScopeImage2 As PictureBox = frmMain.PictureBox_Scope2
 
     Public Sub SetImage(ByVal Path As String)
-        ScopeImage.Image = New Bitmap(Path)
+        ScopeImage.Image = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(Path)))
         ScopeImage.Size = ScopeImage.Image.Size
         ' Move the second box to follow the first one's new width. For example, first at X=10 with
         ' width 640 puts the second at X=675.
@@ -16,7 +16,7 @@ Public Class Class_OTDR_Scope_Tab
     End Sub
 
     Public Sub SetImage2(ByVal Path As String)
-        ScopeImage2.Image = New Bitmap(Path)
+        ScopeImage2.Image = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(Path)))
         ScopeImage2.Size = ScopeImage2.Image.Size
     End Sub
 
