@@ -133,7 +133,7 @@ Public Class Class_OTDR_Summary_Tab
 
         cell.text = t
 
-        frmMain.Tab_Measurements.Invalidate(cell.rect_Print)
+        frmMain.Tab_Summary.Invalidate(cell.rect_Print)
 
         AutoSize()
 
@@ -245,6 +245,7 @@ Public Class Class_OTDR_Summary_Tab
             t.Link.LossPass = True
             Cells.SpanLoss.style = DefaultCellStyle
             UpdateCell(Cells.SpanLoss, t.Link.Loss.ToString("f2") & " dB")
+            UpdateCell(Cells.SpanLossLimit, "")
 
             'Set total span loss limit
             If Not t.TestStandard Is Nothing Then 'check against test standard
