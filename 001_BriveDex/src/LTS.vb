@@ -321,6 +321,7 @@ Public Class LTS
 
         img = Image.FromFile(path)
         imgBytes = converter.ConvertTo(img, GetType(Byte()))
+        img.Dispose()
 
         fileData_Image1 = New Byte() {&H42, &H4D, &H50, &H31, _
                                       &HB, &HD, &H11, &H13, _
@@ -342,6 +343,7 @@ Public Class LTS
 
         img = Image.FromFile(path)
         imgBytes = converter.ConvertTo(img, GetType(Byte()))
+        img.Dispose()
 
         fileData_Image2 = New Byte() {&H42, &H4D, &H50, &H32, _
                                       &HB, &HD, &H11, &H13, _
@@ -480,12 +482,13 @@ Public Class LTS
             totalWriteData = totalWriteData.Concat(fileData_Header).ToArray
         End If
 
-        ' A failed write is dropped without notice, and reloadFile then reads back whatever is
+        ' A failed write is reported to the user, and reloadFile then reads back whatever is
         ' still on disk.
         Try
             IO.File.WriteAllBytes(LoadedFilePath, totalWriteData)
         Catch ex As Exception
-            ' ignore exceptions
+            ' report the failed write
+            MsgBox("Unable to save " & LoadedFilePath & ": " & ex.Message, MsgBoxStyle.Exclamation)
         End Try
 
     End Sub
@@ -515,6 +518,7 @@ Public Class LTS
                 ' skip forward to the next port data, and populate with nothing
                 p += 7
                 measurements(c).value = 0
+                measurements(c).relative = 0
                 measurements(c).reference = 0
                 measurements(c).flag = 0
             Else
@@ -559,6 +563,7 @@ Public Class LTS
             ' columns.
             If fileData_Instrument(p) = &HA0 Then
                 Dim floatConverterArray(3) As Byte
+                Dim gridRow As Integer = 0
                 p += 1
                 testStandard = fileData_Instrument(p)
                 p += 1
@@ -581,17 +586,22 @@ Public Class LTS
                         measurements(c).pass = True
                     End If
                     p += 4
-                    If activeFile Then
-                        frmMain.LTS_DataGridView.Rows(c).Cells(4).Value = If(measurements(c).pass, "Pass", "Fail")
-                        frmMain.LTS_DataGridView.Rows(c).Cells(5).Value = measurements(c).loss.ToString("f2")
-                        frmMain.LTS_DataGridView.Rows(c).Cells(6).Value = measurements(c).budget.ToString("f2")
-                        frmMain.LTS_DataGridView.Rows(c).Cells(7).Value = measurements(c).margin.ToString("f2")
+                    If activeFile And measurements(c).wavelength <> 0 And measurements(c).wavelength <> 65535 Then
+                        frmMain.LTS_DataGridView.Rows(gridRow).Cells(4).Value = If(measurements(c).pass, "Pass", "Fail")
+                        frmMain.LTS_DataGridView.Rows(gridRow).Cells(5).Value = measurements(c).loss.ToString("f2")
+                        frmMain.LTS_DataGridView.Rows(gridRow).Cells(6).Value = measurements(c).budget.ToString("f2")
+                        frmMain.LTS_DataGridView.Rows(gridRow).Cells(7).Value = measurements(c).margin.ToString("f2")
+                        gridRow += 1
                     End If
                 Next
             End If
         Catch ex As Exception
             ' ignore missing standard test information
         End Try
+
+        If activeFile = False Then
+            Return
+        End If
 
         ' Update Table Display
         Try
@@ -897,6 +907,7 @@ Public Class LTS
         Dim fileBuff As Byte()
 
         fileBuff = IO.File.ReadAllBytes(path)
+        If fileBuff.Length < 10 Then Return False
 
         '   "SOF",&H0,0,1,"LTS",0
 
@@ -930,6 +941,8 @@ Public Class LTS
         Catch
             Return Date.Now
         End Try
+
+        If fileBuff.Length < 88 Then Return New Date(Date.Now.Year, Date.Now.Month, Date.Now.Day)
 
         fileMonth = fileBuff(82)
         fileMonth <<= 8

@@ -373,8 +373,8 @@ Public Class LTS
 
     ''' <summary>
     ''' Writes the blocks as instrument data, image 1, image 2, header. loadFile depends on this
-    ''' order to find where the instrument data ends. Does nothing when no file is loaded. Write
-    ''' errors are swallowed, so a failed save is not reported.
+    ''' order to find where the instrument data ends. Does nothing when no file is loaded. A write
+    ''' error is reported to the user.
     ''' </summary>
     Public Sub saveFile()
         If LoadedFilePath IsNot Nothing Then
@@ -398,6 +398,7 @@ Public Class LTS
             Try
                 System.IO.File.WriteAllBytes(LoadedFilePath, newFileData)
             Catch ex As Exception
+                MessageBox.Show(ex.Message, My.Resources.str_Error, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
         End If
@@ -745,7 +746,8 @@ Public Class LTS
         Dim LTSData As Byte() = System.IO.File.ReadAllBytes(path)
 
         ' Checks the fixed 10-byte signature at the start of the file. A file shorter than 10
-        ' bytes throws IndexOutOfRangeException instead of returning False.
+        ' bytes is not an LTS file.
+        If LTSData.Length < 10 Then Return False
         If LTSData(0) <> Asc("S") Then Return False             'S
         If LTSData(1) <> Asc("O") Then Return False             'O
         If LTSData(2) <> Asc("F") Then Return False             'F
