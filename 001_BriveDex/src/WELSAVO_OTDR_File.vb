@@ -229,7 +229,7 @@ Public Class WELSAVO_OTDR_File
         GUID = ReadU32()
         ProjectGUID = ReadU32() ' Not applicable to SYDANIA devices.  Care about this for legacy files, it's not clear to me where this comes from.
         ' The year is stored as an offset from 2000, so earlier years cannot be represented.
-        Dim year As UInt16 = ReadU16() + 2000
+        Dim year As Integer = ReadU16() + 2000
         Dim month As UInt16 = ReadU16()
         Dim day As UInt16 = ReadU16()
         Dim hours As UInt16 = ReadU16()
@@ -306,6 +306,7 @@ Public Class WELSAVO_OTDR_File
     End Sub
 
     Private Sub ParseEvents()
+        Events.Clear()
         Dim magic As UInt16 = ReadU16()
         HasEvents = (magic = WELSAVO_OTDR_File.MagicEvents)
         If Not HasEvents Then
