@@ -66,8 +66,8 @@ Public Class Bidirectional_Analysis
 
         Next
 
-        'Calculate one point in kilometers
-        Dim onePoint As Double = trc1.RangeInMeters * 0.02 / 1000
+        'Match window in kilometers (0.02 km / 20 m)
+        Dim onePoint As Double = 0.02
 
         'For every event in the reference file
         For Each e1 As OTDR_Event_Class In trc1.Events.Collection
@@ -126,8 +126,8 @@ Public Class Bidirectional_Analysis
 
     Private Shared Function MatchEvent(ByRef e1 As OTDR_Event_Class, ByRef e2 As OTDR_Event_Class, threshold As Double) As Boolean
 
-        ' Strict bounds around e2, in kilometers. The threshold passed in is 2% of the primary
-        ' range, so a 20000 m range gives 0.4 km either side.
+        ' Strict bounds around e2, in kilometers. The threshold passed in is 0.02 km, so the
+        ' window is 20 m either side.
         If e1.DistanceInKilometers > e2.DistanceInKilometers - threshold And e1.DistanceInKilometers < e2.DistanceInKilometers + threshold Then
             Return True
         Else
