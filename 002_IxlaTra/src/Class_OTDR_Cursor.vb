@@ -180,7 +180,7 @@ Public Class Class_OTDR_Cursor
             SpliceZones(1).EndPoints(0).Refresh(NewIndex(2))
             SpliceZones(1).EndPoints(1).Refresh(NewIndex(3))
 
-            ShowSpliceZones()
+            If Line.IsVisible Then ShowSpliceZones() Else HideSpliceZones()
         ElseIf My.Settings.LossMode = "LSA" Then
             SpliceZones(0).EndPoints(0).Refresh(SpliceZones(0).MyCurve(0))
             SpliceZones(0).EndPoints(1).Refresh(SpliceZones(0).MyCurve(SpliceZones(0).MyCurve.NPts - 1 + SpliceZones(0).EndPoints(1).CursorOffset))
@@ -188,7 +188,7 @@ Public Class Class_OTDR_Cursor
             SpliceZones(1).EndPoints(0).Refresh(SpliceZones(1).MyCurve(SpliceZones(1).EndPoints(0).CursorOffset))
             SpliceZones(1).EndPoints(1).Refresh(SpliceZones(1).MyCurve(SpliceZones(1).MyCurve.NPts - 1))
 
-            ShowSpliceZones()
+            If Line.IsVisible Then ShowSpliceZones() Else HideSpliceZones()
         Else
             HideSpliceZones()
         End If
