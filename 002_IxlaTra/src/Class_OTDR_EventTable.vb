@@ -266,7 +266,7 @@ Public Class Class_OTDR_EventTable
             txt = FormatNumber(e.Loss, 3, TriState.True) + " dB"
         End If
         Loss = n.SubItems.Add(txt)
-        If e.Flags.Span = False And e.Flags.Pass.Loss = False And Pass.Text = "Fail" Then
+        If e.Flags.Span = False And e.Flags.Pass.Loss = False And Pass.Text = My.Resources.str_Fail Then
             'Does this event have a failing loss flag , and is the event a failure?
             'if so show in RED, for failing
             Loss.ForeColor = Color.Red
