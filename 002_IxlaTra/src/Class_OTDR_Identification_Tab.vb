@@ -84,7 +84,7 @@ Public Class Class_OTDR_Identification_Tab
 
     Public Sub UpdateCell(ByRef cell As My_Table_Cell_Class, t As String)
         cell.text = t
-        frmMain.Tab_Measurements.Invalidate(cell.rect_Print)
+        frmMain.Tab_Identification.Invalidate(cell.rect_Print)
         AutoSize()
     End Sub
 
