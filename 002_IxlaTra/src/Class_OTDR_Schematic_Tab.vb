@@ -4,12 +4,12 @@ Public Class Class_OTDR_Schematic_Tab
     Public drawAreaHeight As Integer = 100000
 
     Public Sub Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs)
-        ' Layout depends on the visible width, so the items are rebuilt only when the clip size
-        ' changes and are reused on other paints. Any clip size other than the 100000 starting
+        ' Layout depends on the tab width, so the items are rebuilt only when the tab size
+        ' changes and are reused on other paints. Any tab size other than the 100000 starting
         ' values triggers a build on the first paint.
-        If drawAreaWidth <> e.Graphics.VisibleClipBounds.Width Or drawAreaHeight <> e.Graphics.VisibleClipBounds.Height Then
-            Me.drawAreaWidth = e.Graphics.VisibleClipBounds.Width
-            Me.drawAreaHeight = e.Graphics.VisibleClipBounds.Height
+        If drawAreaWidth <> frmMain.Tab_Schematic.ClientSize.Width Or drawAreaHeight <> frmMain.Tab_Schematic.ClientSize.Height Then
+            Me.drawAreaWidth = frmMain.Tab_Schematic.ClientSize.Width
+            Me.drawAreaHeight = frmMain.Tab_Schematic.ClientSize.Height
             With frmMain.OTDR.Graph
                 CreateFromTrace(.PrimaryTrace)
             End With
@@ -37,6 +37,11 @@ Public Class Class_OTDR_Schematic_Tab
         Dim y = top
         Dim w = 50
         Dim h = 50
+        For Each old As SchematicItem In items
+            If old.font IsNot Nothing Then
+                old.font.Dispose()
+            End If
+        Next
         items.Clear()
 
 
