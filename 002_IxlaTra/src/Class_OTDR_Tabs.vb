@@ -7,18 +7,18 @@ Public Class Class_OTDR_Scope_Tab
     Public ScopeImage2 As PictureBox = frmMain.PictureBox_Scope2
 
     ''' <summary>
-    ''' The file stays open for as long as the bitmap is in use. This throws if the path is missing
-    ''' or is not a readable image.
+    ''' The file is read into memory, so it is not held open while the bitmap is in use. This
+    ''' throws if the path is missing or is not a readable image.
     ''' </summary>
     Public Sub SetImage(Path As String)
-        ScopeImage.Image = New Bitmap(Path)
+        ScopeImage.Image = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(Path)))
         ScopeImage.Size = ScopeImage.Image.Size
         ' The first picture's width can change, so the second picture is moved here to keep the 25
         ' px gap.
         ScopeImage2.Location = New Point(ScopeImage.Location.X + ScopeImage.Size.Width + 25, ScopeImage.Location.Y)
     End Sub
     Public Sub SetImage2(Path As String)
-        ScopeImage2.Image = New Bitmap(Path)
+        ScopeImage2.Image = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(Path)))
         ScopeImage2.Size = ScopeImage2.Image.Size
     End Sub
     ''' <summary>
@@ -175,7 +175,7 @@ Public Class Class_OTDR_Summary_Tab
     ''' </summary>
     Public Sub UpdateCell(ByRef cell As My_Table_Cell_Class, t As String)
         cell.text = t
-        frmMain.Tab_Measurements.Invalidate(cell.rect_Print)
+        frmMain.Tab_Summary.Invalidate(cell.rect_Print)
         AutoSize()
     End Sub
     ''' <summary>
@@ -251,6 +251,7 @@ Public Class Class_OTDR_Summary_Tab
             End If
         End If
         t.Link.LossPass = True
+        UpdateCell(Cells.SpanLossLimit, "")
         Cells.SpanLoss.style = DefaultCellStyle
         UpdateCell(Cells.SpanLoss, t.Link.Loss.ToString("f2") & " dB")
         'Determine Link Loss Pass
