@@ -58,9 +58,9 @@ Public Class Class_Print_LTS_Trend
         frmMain.LTS_PrintMeasurements_Trend(e, printVars)
         frmMain.LTS_PrintFooter_Trend(e, printVars)
 
-        ' More pages are requested while any name remains, even a non-LTS one, which the next call
-        ' then skips.
-        If printVars.fileCollection.Count = 0 Then
+        ' More pages are requested only while an LTS name remains; non-LTS names before it are
+        ' skipped by the next call.
+        If Not printVars.fileCollection.Exists(Function(f) LTS.isLTSFile(f)) Then
             e.HasMorePages = False
         Else
             e.HasMorePages = True
