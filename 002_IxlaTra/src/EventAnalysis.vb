@@ -159,9 +159,8 @@ Public Class EventAnalysis
 
             Else
 
-                ' Only Enabled is tested here, unlike the reflective branch, which also requires
-                ' Valid.
-                If t.Thresholds.SpliceLoss.Enabled Then
+                ' Enabled and Valid are both tested here, as in the reflective branch.
+                If t.Thresholds.SpliceLoss.Enabled And t.Thresholds.SpliceLoss.Valid Then
                     CheckLoss = True
                     SplLossThr = t.Thresholds.SpliceLoss.Value
                 End If
