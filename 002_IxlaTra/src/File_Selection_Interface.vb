@@ -160,20 +160,22 @@ Public Class File_Selection_Interface
                 System.IO.Directory.CreateDirectory(DirectoryName)
             End If
             Try
-                Dim Stream As New System.IO.FileStream(path, FileMode.Create)
-                serializer.Serialize(Stream, Me)
-                Stream.Close()
+                Using Stream As New System.IO.FileStream(path, FileMode.Create)
+                    serializer.Serialize(Stream, Me)
+                    Stream.Close()
+                End Using
             Catch ex As Exception
-                Return
+                Throw
             End Try
         End Sub
 
         Public Sub Load(ByVal path As String)
             Dim deserializer As New XmlSerializer(GetType(InstrumentProject))
-            Dim Stream As New FileStream(path, FileMode.Open)
-            Dim temp As InstrumentProject = CType(deserializer.Deserialize(Stream), InstrumentProject)
-            Me.Copy(temp)
-            Stream.Close()
+            Using Stream As New FileStream(path, FileMode.Open)
+                Dim temp As InstrumentProject = CType(deserializer.Deserialize(Stream), InstrumentProject)
+                Me.Copy(temp)
+                Stream.Close()
+            End Using
             Me.ProcessRaw()
         End Sub
 
@@ -237,6 +239,12 @@ Public Class File_Selection_Interface
             End Try
 
             Try
+                Me.Thresholds.EOFLossThreshold = (Me.Thresholds.Raw.EOFLossThreshold / 1000).ToString("f2") + " dB"
+            Catch ex As Exception
+                Me.Thresholds.EOFLossThreshold = "?"
+            End Try
+
+            Try
                 Me.Thresholds.LinkLossThreshold = (Me.Thresholds.Raw.LinkLossThreshold / 1000).ToString("f2") + " dB"
             Catch ex As Exception
                 Me.Thresholds.LinkLossThreshold = "?"
@@ -284,27 +292,31 @@ Public Class File_Selection_Interface
             Dim p As New Packet(4)
 
             port.Open()
-            Thread.Sleep(100)
-
-            port.Write({AscW("H")}, 0, 1)
-            Thread.Sleep(100)
-
-            port.Write({(Me.Address >> 24) And 255}, 0, 1)
-            port.Write({(Me.Address >> 16) And 255}, 0, 1)
-            port.Write({(Me.Address >> 8) And 255}, 0, 1)
-            port.Write({(Me.Address) And 255}, 0, 1)
-
-            p.Read(port)
-            Dim l As UInt32 = p.ReadU32
-
-            If l <> 0 Then
-                p = New Packet(l)
-                p.Read(port, progressBar)
+            Try
                 Thread.Sleep(100)
-                Array.Resize(Me.Data, p.data.Length)
-                Array.Copy(p.data, Me.Data, p.data.Length)
-                port.Close()
-            End If
+
+                port.Write({AscW("H")}, 0, 1)
+                Thread.Sleep(100)
+
+                port.Write({(Me.Address >> 24) And 255}, 0, 1)
+                port.Write({(Me.Address >> 16) And 255}, 0, 1)
+                port.Write({(Me.Address >> 8) And 255}, 0, 1)
+                port.Write({(Me.Address) And 255}, 0, 1)
+
+                p.Read(port)
+                Dim l As UInt32 = p.ReadU32
+
+                If l <> 0 Then
+                    p = New Packet(l)
+                    p.Read(port, progressBar)
+                    Thread.Sleep(100)
+                    Array.Resize(Me.Data, p.data.Length)
+                    Array.Copy(p.data, Me.Data, p.data.Length)
+                    port.Close()
+                End If
+            Finally
+                If port.IsOpen Then port.Close()
+            End Try
         End Sub
 
         Public Function Save(path As String) As String
@@ -351,6 +363,7 @@ Public Class File_Selection_Interface
                         found1 = True
                     Else
                         For j As Integer = 0 To 32
+                            If i + 7 + j >= Me.Data.Length Then Exit For
                             Dim c As Char = ChrW(Me.Data(i + 7 + j))
                             If c = vbNullChar Then
                                 Exit For
@@ -602,7 +615,7 @@ Public Class File_Selection_Interface
         Next
         name = System.Text.ASCIIEncoding.ASCII.GetString(n_b)
 
-        For i As Integer = 0 To 7
+        For i As Integer = 0 To 8
             If t_b(i) = 0 Then
                 Array.Resize(t_b, i)
                 Exit For
@@ -714,7 +727,7 @@ Public Class File_Selection_Interface
     End Sub
 
     Private Sub File_Transfer_Interface_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-        My.Forms.frmMain.SerialPort1.Write({4}, 0, 1)
+        If My.Forms.frmMain.SerialPort1.IsOpen Then My.Forms.frmMain.SerialPort1.Write({4}, 0, 1)
         If My.Forms.frmMain.ConnectionManagerThread IsNot Nothing Then
             My.Forms.frmMain.ConnectionManagerThread.Resume()
         End If
