@@ -94,7 +94,7 @@ Public Class File_Transfer_Interface
     Private Function ConvertFrom7000AScopeFileToBitmap(ByRef f As File_Selection_Interface.InstrumentFile, path As String) As Boolean
         ' The image is 240 x 200 = 48000 pixels at one byte each, read from offset 50. f.Data
         ' shorter than 48050 bytes throws, and the caller catches it.
-        Dim image As New Bitmap(240, 200, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+        Using image As New Bitmap(240, 200, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
         Dim data(48000) As Byte
 
         For i = 0 To 47999
@@ -122,11 +122,12 @@ Public Class File_Transfer_Interface
                 System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(path))
             End If
         Catch ex As Exception
-            Return ex.Message
+            Throw
         End Try
         ' Save errors propagate to the caller's Try.
         image.Save(path, System.Drawing.Imaging.ImageFormat.Bmp)
         Return True
+        End Using
     End Function
 
     'passed a reference to a byte array, and truncates the first 41 bytes, 
@@ -159,13 +160,13 @@ Public Class File_Transfer_Interface
         For Each f As File_Selection_Interface.InstrumentFile In FilesToDownload
             If f IsNot Nothing Then
                 p.label2 = My.Resources.str_Currently_Downloading_ & " " & f.Name & "(" & f.Type & ")"
-                BackgroundWorker1.ReportProgress(0, p)
+                BackgroundWorker1.ReportProgress(0, New BkgWorkerProgressClass With {.label1 = p.label1, .label2 = p.label2, .totalTransferred = p.totalTransferred, .currentTransferred = p.currentTransferred})
 
                 f.Download(SerialPort1, ProgressBar_Current)
                 p.totalTransferred += 1
                 p.currentTransferred = f.Data.Length
                 p.label1 = "Complete: " & p.totalTransferred.ToString & " of " & FilesToDownload.Count.ToString & " files"
-                BackgroundWorker1.ReportProgress(0, p)
+                BackgroundWorker1.ReportProgress(0, New BkgWorkerProgressClass With {.label1 = p.label1, .label2 = p.label2, .totalTransferred = p.totalTransferred, .currentTransferred = p.currentTransferred})
 
                 Dim sPath As String
                 If ProjectMode = True Then
@@ -228,6 +229,10 @@ Public Class File_Transfer_Interface
     ''' same text to tell whether anything was logged.
     ''' </summary>
     Private Sub AddErrorMessage(ByVal s As String)
+        If TextBox_Errors.InvokeRequired Then
+            TextBox_Errors.Invoke(New Action(Of String)(AddressOf AddErrorMessage), s)
+            Return
+        End If
         If TextBox_Errors.Text = My.Resources.str_No_warnings_or_errors_so_far Then
             TextBox_Errors.Text = ""
         End If
@@ -274,6 +279,9 @@ Public Class File_Transfer_Interface
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         ' On errors the form stays open so the log can be read. The "Continue" text is what
         ' Button_Cancel_Click tests.
+        If e.Error IsNot Nothing Then
+            AddErrorMessage(e.Error.Message)
+        End If
         If TextBox_Errors.Text <> My.Resources.str_No_warnings_or_errors_so_far Then
             MessageBox.Show(My.Resources.str_Errors_occurred_during_transfer__See_error_log, My.Resources.str_Error, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Button_Cancel.Text = My.Resources.str_Continue
