@@ -100,16 +100,16 @@ Public Class Form_TelcordiaHeaderEditor
             ApplyHeaderToTrace(.PrimaryTrace)
 
             ' Process all files in the list
-            Try
-                ' item.Name holds the file path. The list can include the primary trace, which
-                ' then also gets its cable and fiber IDs. The first exception ends the loop, so
-                ' later files stay unchanged, and the form still closes.
-                For Each item As ListViewItem In frmMain.ListView_FileList.Items
+            ' item.Name holds the file path. The list can include the primary trace, which
+            ' then also gets its cable and fiber IDs. A file that fails is reported and the
+            ' loop goes on with the next one.
+            For Each item As ListViewItem In frmMain.ListView_FileList.Items
+                Try
                     If File.Exists(item.Name) Then SaveHeader(item.Name)
-                Next
-            Catch ex As Exception
-
-            End Try
+                Catch ex As Exception
+                    MessageBox.Show(item.Name & Environment.NewLine & ex.Message, My.Resources.str_Error, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End Try
+            Next
 
         End With
         Me.Close()
@@ -131,15 +131,15 @@ Public Class Form_TelcordiaHeaderEditor
             ApplyHeaderToTrace(.PrimaryTrace)
 
             ' Process all selected files in the list
-            Try
-                ' Same rules as the folder apply: missing files are skipped and an exception stops
-                ' the remaining ones.
-                For Each item As ListViewItem In frmMain.ListView_FileList.SelectedItems
+            ' Same rules as the folder apply: missing files are skipped and a file that fails
+            ' is reported while the remaining ones are still processed.
+            For Each item As ListViewItem In frmMain.ListView_FileList.SelectedItems
+                Try
                     If File.Exists(item.Name) Then SaveHeader(item.Name)
-                Next
-            Catch ex As Exception
-
-            End Try
+                Catch ex As Exception
+                    MessageBox.Show(item.Name & Environment.NewLine & ex.Message, My.Resources.str_Error, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End Try
+            Next
 
         End With
         Me.Close()
