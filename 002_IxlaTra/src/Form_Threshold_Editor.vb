@@ -21,8 +21,7 @@ Public Class Form_Threshold_Editor
 
     ''' <summary>
     ''' While True, the TextChanged, CheckedChanged and SelectedValueChanged handlers return at
-    ''' once. Init sets it so its own writes don't switch the preset to Custom or call Init again
-    ''' from inside Init.
+    ''' once. Init sets it so its own writes don't switch the preset to Custom.
     ''' </summary>
     Private programmaticInput As Boolean = False
 
@@ -62,10 +61,9 @@ Public Class Form_Threshold_Editor
 
     Private Sub Init(Thresholds As OTDR_Trace_Class.OTDR_Trace_Thresholds, Standard As frmMain.TestStandardClass)
 
-        ' This is set before Clear because Clear unchecks boxes, empties texts and selects Custom,
-        ' and each of those raises a handler. Init also runs from
-        ' ComboBox_Presets_SelectedValueChanged, and without this guard selecting Standard.Name
-        ' below would re-enter Init.
+        ' This is set before Clear because Clear unchecks boxes and empties texts, and each of
+        ' those raises a handler. Init also runs from ComboBox_Presets_SelectedValueChanged, which
+        ' takes only the user's own choice, so selecting Standard.Name below does not re-enter Init.
         programmaticInput = True
 
         Clear()
@@ -408,6 +406,10 @@ Public Class Form_Threshold_Editor
             End If
         Next
 
+        If ErrMessage <> "" Then
+            MessageBox.Show(ErrMessage, My.Resources.str_File_not_found, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
+
         ' Pass status is refreshed once, after every file has been saved.
         frmMain.FileList_Refresh_PassStatus()
         Me.Close()
@@ -437,6 +439,10 @@ Public Class Form_Threshold_Editor
                 End If
             End If
         Next
+
+        If ErrMessage <> "" Then
+            MessageBox.Show(ErrMessage, My.Resources.str_File_not_found, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
 
         frmMain.FileList_Refresh_PassStatus()
         Me.Close()
@@ -528,6 +534,27 @@ Public Class Form_Threshold_Editor
                     t.TrendData.SystemORLEnabled = True
                     t.TrendData.SystemORLMax = Single.Parse(TextBox_SystemORL.Text)
                 End If
+
+            Else
+
+                'Not a trend file - these are set in the trace's own thresholds
+
+                t.TestStandard = Nothing
+
+                t.Thresholds.SpliceLoss.Enabled = CheckBox_SpliceLoss.Checked
+                If CheckBox_SpliceLoss.Checked Then t.Thresholds.SpliceLoss.Value = Double.Parse(TextBox_SpliceLoss.Text)
+
+                t.Thresholds.ConnectorLoss.Enabled = CheckBox_ConnectorLoss.Checked
+                If CheckBox_ConnectorLoss.Checked Then t.Thresholds.ConnectorLoss.Value = Double.Parse(TextBox_ConnectorLoss.Text)
+
+                t.Thresholds.Reflectance.Enabled = CheckBox_Reflectance.Checked
+                If CheckBox_Reflectance.Checked Then t.Thresholds.Reflectance.Value = Double.Parse(TextBox_Reflectance.Text)
+
+                t.Thresholds.SystemORL.Enabled = CheckBox_SystemORL.Checked
+                If CheckBox_SystemORL.Checked Then t.Thresholds.SystemORL.Value = Double.Parse(TextBox_SystemORL.Text)
+
+                t.Thresholds.LinkLoss.Enabled = CheckBox_LinkLoss.Checked
+                If CheckBox_LinkLoss.Checked Then t.Thresholds.LinkLoss.Value = Double.Parse(TextBox_LinkLoss.Text)
 
             End If
         End If
@@ -705,7 +732,7 @@ Public Class Form_Threshold_Editor
         Return Nothing
     End Function
 
-    Private Sub ComboBox_Presets_SelectedValueChanged(sender As Object, e As EventArgs) Handles ComboBox_Presets.SelectedValueChanged
+    Private Sub ComboBox_Presets_SelectedValueChanged(sender As Object, e As EventArgs) Handles ComboBox_Presets.SelectionChangeCommitted
         If programmaticInput Then Exit Sub
         ' When Custom is chosen, Init receives Nothing, because Custom is not in the name table.
         ' Init then repopulates the fields from the trace file.
