@@ -22,13 +22,13 @@ Public Class HeaderClass
     Public Notes As String
 
     ''' <summary>
-    ''' Customer is not reset here, so after New it stays Nothing while the other fields are empty
-    ''' strings.
+    ''' Every field is reset here to an empty string, so after New none of them is Nothing.
     ''' </summary>
     Public Sub ClearAll()
         Description = ""
         Company = ""
         TestDate = ""
+        Customer = ""
         Serial = ""
         Model = ""
         OperatorName = ""
