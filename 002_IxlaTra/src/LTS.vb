@@ -276,6 +276,7 @@ Public Class LTS
 
         Dim converter As New ImageConverter()
         Dim imageBytes As Byte() = converter.ConvertTo(img, GetType(Byte()))
+        img.Dispose()
         fileData_Image1 = New Byte() {66, 77, 80, 49, 11, 13, 17, 19, 23, 29}                                   'BMP1
         fileData_Image1 = fileData_Image1.Concat(imageBytes).ToArray()                                          'bytearray
         fileData_Image1 = fileData_Image1.Concat(New Byte() {69, 78, 68, 95, 66, 77, 80, 49, 23, 29}).ToArray   'END_BMP1
@@ -290,6 +291,7 @@ Public Class LTS
 
         Dim converter As New ImageConverter()
         Dim imageBytes As Byte() = converter.ConvertTo(img, GetType(Byte()))
+        img.Dispose()
         fileData_Image2 = New Byte() {66, 77, 80, 50, 11, 13, 17, 19, 23, 29}                                   'BMP2
         fileData_Image2 = fileData_Image2.Concat(imageBytes).ToArray()                                          'bytearray
         fileData_Image2 = fileData_Image2.Concat(New Byte() {69, 78, 68, 95, 66, 77, 80, 50, 23, 29}).ToArray   'END_BMP2
@@ -421,6 +423,7 @@ Public Class LTS
             If measurements(i).wavelength = 0 Or measurements(i).wavelength = &HFFFF Then
                 start += 7
                 measurements(i).value = 0
+                measurements(i).relative = 0
                 measurements(i).reference = 0
                 measurements(i).flag = 0
             Else
@@ -468,6 +471,7 @@ Public Class LTS
             ' per slot. Otherwise testStandard stays FF.
             If fileData_Instrument(start) = 160 Then
                 Dim temperay As Byte() = New Byte(4 - 1) {}
+                Dim rowIndex As Integer = 0
                 start += 1
                 testStandard = fileData_Instrument(start)
                 start += 1
@@ -496,11 +500,12 @@ Public Class LTS
                     start += 4
 
 
-                    If activeFile = True Then
-                        frmMain.LTS_DataGridView.Rows(i).Cells(4).Value = If(measurements(i).pass = True, "Pass", "Fail")
-                        frmMain.LTS_DataGridView.Rows(i).Cells(5).Value = measurements(i).loss.ToString("f2")
-                        frmMain.LTS_DataGridView.Rows(i).Cells(6).Value = measurements(i).budget.ToString("f2")
-                        frmMain.LTS_DataGridView.Rows(i).Cells(7).Value = measurements(i).margin.ToString("f2")
+                    If activeFile = True AndAlso measurements(i).wavelength <> 0 AndAlso measurements(i).wavelength <> &HFFFF Then
+                        frmMain.LTS_DataGridView.Rows(rowIndex).Cells(4).Value = If(measurements(i).pass = True, "Pass", "Fail")
+                        frmMain.LTS_DataGridView.Rows(rowIndex).Cells(5).Value = measurements(i).loss.ToString("f2")
+                        frmMain.LTS_DataGridView.Rows(rowIndex).Cells(6).Value = measurements(i).budget.ToString("f2")
+                        frmMain.LTS_DataGridView.Rows(rowIndex).Cells(7).Value = measurements(i).margin.ToString("f2")
+                        rowIndex += 1
                     End If
                 Next
             End If
@@ -512,6 +517,7 @@ Public Class LTS
         Try
             ' With no table, only the reading columns (1 to 3) are shown. With a table, only the
             ' pass, loss, budget and margin columns (4 to 7) are shown.
+            If activeFile = True Then
             If testStandard = &HFF Then
                 frmMain.LTS_DataGridView.Columns.Item(1).Visible = True
                 frmMain.LTS_DataGridView.Columns.Item(2).Visible = True
@@ -528,6 +534,7 @@ Public Class LTS
                 frmMain.LTS_DataGridView.Columns.Item(5).Visible = True
                 frmMain.LTS_DataGridView.Columns.Item(6).Visible = True
                 frmMain.LTS_DataGridView.Columns.Item(7).Visible = True
+            End If
             End If
         Catch ex As Exception
 
