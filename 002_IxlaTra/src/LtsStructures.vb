@@ -31,6 +31,7 @@ Public Class LTS_Measurement
         If other Is Nothing Then Return -1
 
         If Me.wavelength = 0 Then
+            If other.wavelength = 0 Then Return 0
             Return 1
         ElseIf other.wavelength = 0 Then
             Return -1
