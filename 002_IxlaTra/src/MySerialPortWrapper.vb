@@ -97,8 +97,8 @@ Public Class MySerialPortWrapper
     End Sub
 
     ''' <summary>
-    ''' Returns the first start from 0 through WriteIndex inclusive; a match may run past WriteIndex
-    ''' into older bytes, and an empty pattern matches at 0.
+    ''' Returns the first start from 0 through WriteIndex inclusive; a match must end before WriteIndex,
+    ''' and an empty pattern matches at 0.
     ''' </summary>
     Public Function IndexOf(SearchString As Byte()) As Integer
 
@@ -106,7 +106,7 @@ Public Class MySerialPortWrapper
         For Index As Integer = 0 To WriteIndex
             Match = True
             For Search As Integer = 0 To SearchString.Length - 1
-                If Index + Search > Buffer.Length - 1 Then
+                If Index + Search > WriteIndex - 1 Then
                     Match = False
                     Exit For
                 ElseIf Buffer(Index + Search) <> SearchString(Search) Then
@@ -130,7 +130,7 @@ Public Class MySerialPortWrapper
         For Index As Integer = 0 To WriteIndex
             Match = True
             For Search As Integer = 0 To SearchString.Length - 1
-                If Index + Search > Buffer.Length - 1 Then
+                If Index + Search > WriteIndex - 1 Then
                     Match = False
                     Exit For
                 ElseIf Buffer(Index + Search) <> AscW(SearchString(Search)) Then
