@@ -19,7 +19,7 @@ Public Class My_Table_Cell_Class
         style = s
 
         ' init print rectangle
-        rect_Print = New Rectangle(r.Left + 1 + style.leftMargin, r.Top + 1, r.Width - 2, r.Height - 2)
+        rect_Print = New Rectangle(r.Left + 1 + style.leftMargin, r.Top + 1, r.Width - 2 - style.leftMargin, r.Height - 2)
     End Sub
 
     Public Sub Draw(ByRef e As PaintEventArgs)
@@ -32,6 +32,6 @@ Public Class My_Table_Cell_Class
 
     Public Sub Resize(ByRef newSize As Rectangle)
         rect = newSize
-        rect_Print = New Rectangle(rect.Left + 1 + style.leftMargin, rect.Top + 1, rect.Width - 2, rect.Height - 2)
+        rect_Print = New Rectangle(rect.Left + 1 + style.leftMargin, rect.Top + 1, rect.Width - 2 - style.leftMargin, rect.Height - 2)
     End Sub
 End Class
