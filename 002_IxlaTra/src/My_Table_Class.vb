@@ -223,6 +223,7 @@ Public Class My_Table_Class
             Next
         End If
 
+        g.Dispose()
         Call Resize(left, top)
     End Sub
 
