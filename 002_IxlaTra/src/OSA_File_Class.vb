@@ -54,11 +54,17 @@ Imports System.Runtime.Serialization.Formatters.Binary
                 Return False
             End Try
 
-            If ChrW(data(0)) = "T" Then
-                Loaded = Load_DWDM(data)
-            ElseIf ChrW(data(0)) = "N" Then
-                Loaded = Load_CWDM(data)
-            End If
+            Try
+                If ChrW(data(0)) = "T" Then
+                    Loaded = Load_DWDM(data)
+                ElseIf ChrW(data(0)) = "N" Then
+                    Loaded = Load_CWDM(data)
+                Else
+                    Loaded = False
+                End If
+            Catch ex As Exception
+                Loaded = False
+            End Try
         End If
 
         Return Me.Loaded
@@ -220,7 +226,7 @@ Imports System.Runtime.Serialization.Formatters.Binary
 
         NumChannels = 100
 
-        For i = 1 To 99
+        For i = 1 To 100
             If Me.Pow(i) = -99.99 Then
                 NumChannels = i - 1
                 Exit For
