@@ -34,13 +34,13 @@ Public Class PrintSorter
             Index1 += 1
             Index2 += 1
 
-            If xChar <> yChar Then
+            If xChar <> yChar Or (Char.IsDigit(xChar) And Char.IsDigit(yChar)) Then
 
-                ' Numbers are parsed only where the strings first differ and both characters are
-                ' digits. In "P12" against "P13", the runs read are "2" and "3".
+                ' Numbers are parsed as whole runs wherever both characters are digits. In "P12"
+                ' against "P13", the runs read are "12" and "13".
                 If (Char.IsDigit(xChar) And Char.IsDigit(yChar) = True) Then
 
-                    If xCharList Is Nothing Then xCharList = New Char() {}
+                    xCharList = New Char() {}
                     Array.Resize(xCharList, xCharList.Length + 1)
                     xCharList(xCharList.Length - 1) = xChar
 
@@ -53,11 +53,12 @@ Public Class PrintSorter
                             Array.Resize(xCharList, xCharList.Length + 1)
                             xCharList(xCharList.Length - 1) = xChar
                         Else
+                            Index1 -= 1
                             Exit Do
                         End If
                     Loop
 
-                    If yCharList Is Nothing Then yCharList = New Char() {}
+                    yCharList = New Char() {}
                     Array.Resize(yCharList, yCharList.Length + 1)
                     yCharList(yCharList.Length - 1) = yChar
 
@@ -70,6 +71,7 @@ Public Class PrintSorter
                             Array.Resize(yCharList, yCharList.Length + 1)
                             yCharList(yCharList.Length - 1) = yChar
                         Else
+                            Index2 -= 1
                             Exit Do
                         End If
 
