@@ -12,7 +12,10 @@ Module System_Drawing_Bitmap_Extensions
     Public Function ToByteArray(ByRef bmp As Bitmap) As Byte()
         Dim ms As New MemoryStream()
         ' Saves in the format the image was decoded from, so the bytes keep that encoding.
-        bmp.Save(ms, bmp.RawFormat)
+        ' An image built in memory has no encoder for its raw format, so it is saved as BMP.
+        Dim fmt As System.Drawing.Imaging.ImageFormat = bmp.RawFormat
+        If fmt.Guid = System.Drawing.Imaging.ImageFormat.MemoryBmp.Guid Then fmt = System.Drawing.Imaging.ImageFormat.Bmp
+        bmp.Save(ms, fmt)
         Dim result As Byte() = ms.ToArray()
         Return result
     End Function
@@ -28,7 +31,7 @@ Module System_Drawing_Bitmap_Extensions
     Public Function FromByteArray(ByRef b As Bitmap, ByRef data As Byte()) As Bitmap
         Try
             'Prepare //
-            Dim path As String = IO.Path.Combine(Application.StartupPath, "temp.bmp")
+            Dim path As String = IO.Path.GetTempFileName()
             IO.File.WriteAllBytes(path, data)
             ' FromFile locks the file until disposed; copying into a new Bitmap lets the lock be
             ' released so the Delete can succeed.
