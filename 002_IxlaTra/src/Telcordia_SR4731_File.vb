@@ -73,6 +73,12 @@ Public Class Telcordia_SR4731_File
 ' Scans the window for a 'D'. A failed match further down jumps back here without advancing
 ' DataIndex, so the byte that broke the match is itself tested as a possible 'D'.
 Label_Read_Next_Char:
+            ' A window that starts at or past the end of the file read nothing and holds stale
+            ' bytes, so the scan ends there without a second match.
+            If (BlockIndex - 1) * 200 >= file.Length Then
+                file.Close()
+                Return False
+            End If
             Do While DataIndex < 200
                 c = Data(DataIndex)
                 If (c = 68) Then
@@ -277,7 +283,7 @@ Label_Check_For_Data_Block:
             Array.Copy(Data, 0, MapBlock.Data, 0, BlockLength)
 
         Catch ex As Exception
-
+            Return False
         End Try
 
         Try
@@ -841,7 +847,7 @@ Label_Check_For_Data_Block:
                     Case 1625
                         ScatterCoeffeidient = 40
                     Case 1650
-                        ScatterCoeffeidient = 43
+                        ScatterCoeffeidient = 40
                 End Select
         End Select
 
@@ -1134,7 +1140,7 @@ Label_Check_For_Data_Block:
             Try
 
                 Dim span_event As New OTDR_Event_Class(Trace)
-                ' An exception anywhere in the span step skips the whole event, not just the span.
+                ' An exception anywhere in the span step skips the span; the event is still added.
                 span_event.SpanBeginIndex = FindLaunchLevelIndex(min_splice_index, tti_event.DataPointIndex, Trace)
                 span_event.SpanEndIndex = tti_event.DataPointIndex
                 span_event.Index = span_event.SpanBeginIndex
@@ -1166,13 +1172,13 @@ Label_Check_For_Data_Block:
 
                 ' Spans with a negative length are left out. Keys are the index text followed by
                 ' "S", so a span and its event at the same index do not collide; a repeated key
-                ' throws and skips the event.
+                ' throws and skips the span.
                 If span_event.DistanceInKilometers >= 0 Then
                     Trace.Events.Collection.Add(span_event, span_event.Index.ToString & "S")
                 End If
 
             Catch ex As Exception
-                Continue For
+                min_splice_index = tti_event.DataPointIndex
             End Try
 
             Dim ev As New OTDR_Event_Class(Trace)
@@ -1284,7 +1290,7 @@ Label_Check_For_Data_Block:
                     StartLoc = FindLaunchLevelIndex(0, ev.Index, Trace)
                 End If
 
-                If Custom4Block.ReceiveIndex And (Custom4Block.ReceiveIndex < (DataPointsBlock.NumDataPoints - 1)) And ReceiveIndex Then
+                If Custom4Block.ReceiveIndex <> 0 AndAlso (Custom4Block.ReceiveIndex < (DataPointsBlock.NumDataPoints - 1)) AndAlso ReceiveIndex <> 0 Then
                     EndLoc = Custom4Block.ReceiveIndex
                 Else
                     EndLoc = BeginningEvent.Index
@@ -2997,6 +3003,11 @@ Label_Check_For_Data_Block:
                     ' fields.
                     Me.Events(i).Comment = Telcordia_SR4731_File.Parse_ReadString(Data, index)
                     Me.Events(i).DistanceInKmX1000 = -1
+                    ' The point index is worked out from the propagation time; DataSpacing is the
+                    ' time for 10000 points in the same units.
+                    If Me.Parent.FixedParamsBlock.DataSpacing > 0 Then
+                        Me.Events(i).DataPointIndex = CUInt(Math.Max(0, Math.Round(Me.Events(i).EventPropagationTime * 10000.0# / Me.Parent.FixedParamsBlock.DataSpacing)))
+                    End If
 
                 End If
 
