@@ -38,6 +38,7 @@ Public Class UploadResourcesUI
         ' No cleanup here, because ExtractResourceArchive already deletes the folder when
         ' extraction fails.
         If ExtractResourceArchive(ZipFilePath) = False Then
+            Button_Go.Enabled = True
             Exit Sub
         End If
 
@@ -95,7 +96,14 @@ Public Class UploadResourcesUI
             Dim response As Byte = CByte(frmMain.SerialPort1.ReadByte())
             ' 'K' is the only reply taken as success.
             If response <> Asc("K") Then
+                Me.Hide()
+                Try
+                    Directory.Delete(TempDirectoryPath, True)
+                Catch ex As Exception
+                    MessageBox.Show(My.Resources.str_Could_not_delete_temporary_directory & vbNewLine & TempDirectoryPath & vbNewLine & My.Resources.str_Please_delete_it_manually, My.Resources.str_Warning, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                End Try
                 Me.Close()   ' must have been an error of some sort
+                Exit Sub
             End If
             
             
@@ -173,7 +181,7 @@ Public Class UploadResourcesUI
 
         ' Each CR-separated line is one entry "command|relative path|description", and all three
         ' fields must be present.
-        Dim CommandLines() As String = CommandData.Split(vbCr)
+        Dim CommandLines() As String = CommandData.TrimEnd(ControlChars.Cr, ControlChars.Lf).Split(vbCr)
         NumberOfFilesToUpload = CommandLines.Length
         ProgressBar_Total.Maximum = NumberOfFilesToUpload
         Array.Resize(FilesToUpload, NumberOfFilesToUpload)
@@ -182,6 +190,10 @@ Public Class UploadResourcesUI
         For i = 0 To NumberOfFilesToUpload - 1
             Dim LineSegments() As String = CommandLines(i).Split("|")
             FilesToUpload(i) = New FileToUploadClass
+            If LineSegments.Length < 3 Then
+                MessageBox.Show("One or more lines in the command file do not contain all three fields.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return False
+            End If
             Dim command As Integer
             Try
                 command = CType(LineSegments(0), Integer)
