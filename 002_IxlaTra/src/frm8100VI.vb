@@ -40,8 +40,8 @@ Public Class frm8100VI
         ' Get the point that was clicked
         ' and make it client coordinates.
         Dim p As Point
-        p.X = m.LParam.ToInt32() And 65535
-        p.Y = m.LParam.ToInt32() >> 16
+        p.X = CInt((m.LParam.ToInt64() And &HFFFFL) Xor &H8000L) - &H8000
+        p.Y = CInt(((m.LParam.ToInt64() >> 16) And &HFFFFL) Xor &H8000L) - &H8000
         p = PointToClient(p)
         MyBase.WndProc(m)
         ' If it was a client area click...
@@ -179,6 +179,7 @@ Public Class frm8100VI
       If frmMain.SerialPort1.BytesToRead = 0 Then Exit Sub
       If frmMain.SerialPort1.BytesToRead > 100000 Then
         frmMain.SerialPort1.ReadExisting()  'Emergency flush
+        If frmMain.SerialPort1.BytesToRead = 0 Then Exit Sub
       End If
     Catch Ex As Exception
       COMErrorFlag = True
@@ -351,7 +352,10 @@ Public Class frm8100VI
 
     Dim ByteArray(Length) As Byte
 
-    frmMain.SerialPort1.Read(ByteArray, 0, Length)
+    Dim NumBytes As Integer = 0
+    Do While NumBytes < Length
+      NumBytes += frmMain.SerialPort1.Read(ByteArray, NumBytes, Length - NumBytes)
+    Loop
 
     'Error check
     If UsingErrorCheck Then
@@ -426,11 +430,14 @@ Public Class frm8100VI
           BitmapStream.WriteByte((Palette5(ByValue).ToArgb And 255))
         End If
         Counter -= 3
-        If Counter < 0 Then Exit For
+        If Counter < 54 Then Exit While
       Next
     End While
     Try
+      Dim OldImage As System.Drawing.Image = PictureBox1.Image
+      BitmapStream.Seek(0, IO.SeekOrigin.Begin)
       PictureBox1.Image = System.Drawing.Image.FromStream(BitmapStream)
+      If OldImage IsNot Nothing Then OldImage.Dispose()
       PictureBox1.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
     Catch ex As ArgumentException
       MessageBox.Show("Image Format Exception", "Error", _
