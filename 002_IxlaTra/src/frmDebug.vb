@@ -8,9 +8,11 @@ Public Class frmDebug
     Private Sub Button_DumpDataflash_Click(sender As Object, e As EventArgs) Handles Button_DumpDataflash.Click
         Dim AddressTo_UInt32, AddressFrom_UInt32, AddressDelta As UInt32
 
-        ' Throws on text that is not a decimal number in the UInt32 range.
-        AddressFrom_UInt32 = Convert.ToUInt32(AddressFrom)
-        AddressTo_UInt32 = Convert.ToUInt32(AddressTo)
+        ' Rejects text that is not a decimal number in the UInt32 range.
+        If Not UInt32.TryParse(If(AddressFrom, "0"), AddressFrom_UInt32) OrElse Not UInt32.TryParse(If(AddressTo, "0"), AddressTo_UInt32) Then
+            MessageBox.Show("Addresses must be decimal numbers in the valid range.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
 
         'Sanity checks
         If AddressFrom_UInt32 = AddressTo_UInt32 Then
@@ -38,6 +40,8 @@ Public Class frmDebug
                 frmMain.ConnectionManagerThread.Suspend()
             End If
 
+            Dim CpyAry As Byte() = New Byte() {}
+            Try
             'Put OTDR into dump mode
             frmMain.SerialPort1.Write(New Byte() {60}, 0, 1) 'Put OTDR in code database update mode
             System.Threading.Thread.Sleep(1000) 'Wait for OTDR to enter code download mode
@@ -52,7 +56,6 @@ Public Class frmDebug
             frmMain.SerialPort1.Write(New Byte() {(AddressTo_UInt32 >> 24) And 255, (AddressTo_UInt32 >> 16) And 255, (AddressTo_UInt32 >> 8) And 255, AddressTo_UInt32 And 255}, 0, 4)
 
             Dim CurrentLength, TotalLength As UInt32
-            Dim CpyAry = New Byte() {}
             CurrentLength = 0
             TotalLength = 0
 
@@ -60,11 +63,11 @@ Public Class frmDebug
             Do
                 CurrentLength = frmMain.SerialPort1.BytesToRead
                 Array.Resize(CpyAry, CurrentLength + TotalLength)
-                frmMain.SerialPort1.Read(CpyAry, TotalLength, CurrentLength)
-                TotalLength += CurrentLength
+                TotalLength += frmMain.SerialPort1.Read(CpyAry, TotalLength, CurrentLength)
             Loop Until TotalLength >= AddressDelta
 
             Array.Resize(CpyAry, AddressDelta) 'There might be a bit of extra data here since we are reading whatever's in the serial port, so just resize to what we want
+            Finally
 
             'Give control back to connectionmanager
             If frmMain.ConnectionManagerThread IsNot Nothing Then
@@ -72,6 +75,7 @@ Public Class frmDebug
                 ' connection manager running.
                 frmMain.ConnectionManagerThread.Resume()
             End If
+            End Try
 
             'Save the file
             My.Computer.FileSystem.WriteAllBytes(FilePath, CpyAry, False)
@@ -108,6 +112,7 @@ Public Class frmDebug
         ' the bytes to another fixed path.
         pic = New Bitmap("c:\scope.bmp")
         conv = pic.ToByteArray
+        pic.Dispose()
 
         System.IO.File.WriteAllBytes("C:\test.bmp", conv)
     End Sub
