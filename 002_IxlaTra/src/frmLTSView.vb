@@ -157,38 +157,38 @@ Public Class frmLTSView
             DataGridView1.Rows(0).Cells(1).Value = Rel850
 
             ' Reference is relative minus absolute, e.g. -3.0 - (-10.0) = 7 dBm. It is shown only
-            ' when the absolute reading parsed.
-            If LTSDelta850 <> 9999 Then
+            ' when both the absolute and the relative readings parsed.
+            If LTSDelta850 <> 9999 AndAlso LTSRef850 <> 9999 Then
                 DataGridView1.Rows(0).Cells(2).Value = (LTSRef850 - LTSDelta850).ToString & " dBm"
             End If
 
             DataGridView1.Rows(1).Cells(0).Value = Abs1300
             DataGridView1.Rows(1).Cells(1).Value = Rel1300
-            If LTSDelta1300 <> 9999 Then
+            If LTSDelta1300 <> 9999 AndAlso LTSRef1300 <> 9999 Then
                 DataGridView1.Rows(1).Cells(2).Value = (LTSRef1300 - LTSDelta1300).ToString & " dBm"
             End If
 
             DataGridView1.Rows(2).Cells(0).Value = Abs1310
             DataGridView1.Rows(2).Cells(1).Value = Rel1310
-            If LTSDelta1310 <> 9999 Then
+            If LTSDelta1310 <> 9999 AndAlso LTSRef1310 <> 9999 Then
                 DataGridView1.Rows(2).Cells(2).Value = (LTSRef1310 - LTSDelta1310).ToString & " dBm"
             End If
 
             DataGridView1.Rows(3).Cells(0).Value = Abs1490
             DataGridView1.Rows(3).Cells(1).Value = Rel1490
-            If LTSDelta1490 <> 9999 Then
+            If LTSDelta1490 <> 9999 AndAlso LTSRef1490 <> 9999 Then
                 DataGridView1.Rows(3).Cells(2).Value = (LTSRef1490 - LTSDelta1490).ToString & " dBm"
             End If
 
             DataGridView1.Rows(4).Cells(0).Value = Abs1550
             DataGridView1.Rows(4).Cells(1).Value = Rel1550
-            If LTSDelta1550 <> 9999 Then
+            If LTSDelta1550 <> 9999 AndAlso LTSRef1550 <> 9999 Then
                 DataGridView1.Rows(4).Cells(2).Value = (LTSRef1550 - LTSDelta1550).ToString & " dBm"
             End If
 
             DataGridView1.Rows(5).Cells(0).Value = Abs1625
             DataGridView1.Rows(5).Cells(1).Value = Rel1625
-            If LTSDelta1625 <> 9999 Then
+            If LTSDelta1625 <> 9999 AndAlso LTSRef1625 <> 9999 Then
                 DataGridView1.Rows(5).Cells(2).Value = (LTSRef1625 - LTSDelta1625).ToString & " dBm"
             End If
 
