@@ -32,6 +32,7 @@ Partial Public Class frmMain
                 imwdth = Convert.ToInt32(30 * imRatio)
 
                 e.Graphics.DrawImage(code, e.MarginBounds.Left, e.MarginBounds.Top, imwdth, imhgt)
+                code.Dispose()
             Catch ex As Exception
                 Dim imwdth As Object = My.Resources.trendPrintFooterS.Size.Width
                 Dim imhgt As Object = My.Resources.trendPrintFooterS.Size.Height
@@ -84,59 +85,62 @@ Partial Public Class frmMain
 
         Dim Blue As New SolidBrush(Color.FromArgb(20, 60, 144))
         e.Graphics.DrawString("PM Certification Report - " & IO.Path.GetFileName(printVars.file.LoadedFilePath), printVars.subtitleFont, Blue, posLeft, posTop)
+        Blue.Dispose()
         posTop += 30
 
         'company name
         printVars.cellHeight = e.Graphics.MeasureString(tempStrings(0), printVars.printFont, e.MarginBounds.Width).Height + 7
+        Dim cellFont As New Font(printVars.printFont, FontStyle.Regular)
         Dim cellFormat As New StringFormat
         cellFormat.Alignment = StringAlignment.Near
         cellFormat.LineAlignment = StringAlignment.Center
         cellFormat.Trimming = StringTrimming.EllipsisWord
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, posTop, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight))
-        e.Graphics.DrawString(tempStrings(0), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight - 6), cellFormat)
+        e.Graphics.DrawString(tempStrings(0), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight - 6), cellFormat)
         posTop += printVars.cellHeight
 
         'customer
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, posTop, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight))
-        e.Graphics.DrawString(tempStrings(1), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight - 6), cellFormat)
+        e.Graphics.DrawString(tempStrings(1), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight - 6), cellFormat)
         posTop += printVars.cellHeight
 
         'test date and operator
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, posTop, halfWidth, printVars.cellHeight))
-        e.Graphics.DrawString(tempStrings(2), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
+        e.Graphics.DrawString(tempStrings(2), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + halfWidth, posTop, halfWidth, printVars.cellHeight))
-        e.Graphics.DrawString(tempStrings(3), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + halfWidth + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
+        e.Graphics.DrawString(tempStrings(3), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + halfWidth + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
         posTop += printVars.cellHeight
 
         'fiber type and cable type
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, posTop, halfWidth, printVars.cellHeight))
-        e.Graphics.DrawString(tempStrings(5), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
+        e.Graphics.DrawString(tempStrings(5), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + halfWidth, posTop, halfWidth, printVars.cellHeight))
-        e.Graphics.DrawString(tempStrings(7), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + halfWidth + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
+        e.Graphics.DrawString(tempStrings(7), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + halfWidth + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
         posTop += printVars.cellHeight
 
         'cable id and location from
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, posTop, halfWidth, printVars.cellHeight))
-        e.Graphics.DrawString(tempStrings(8), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
+        e.Graphics.DrawString(tempStrings(8), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + halfWidth, posTop, halfWidth, printVars.cellHeight))
-        e.Graphics.DrawString(tempStrings(9), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + halfWidth + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
+        e.Graphics.DrawString(tempStrings(9), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + halfWidth + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
         posTop += printVars.cellHeight
 
         'fiber id and location to
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, posTop, halfWidth, printVars.cellHeight))
-        e.Graphics.DrawString(tempStrings(10), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
+        e.Graphics.DrawString(tempStrings(10), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + halfWidth, posTop, halfWidth, printVars.cellHeight))
-        e.Graphics.DrawString(tempStrings(11), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + halfWidth + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
+        e.Graphics.DrawString(tempStrings(11), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + halfWidth + 2, posTop + 3, halfWidth, printVars.cellHeight - 6), cellFormat)
         posTop += printVars.cellHeight
 
         'notes
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, posTop, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight * 4))
-        e.Graphics.DrawString(tempNotes, New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight * 4))
+        e.Graphics.DrawString(tempNotes, cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, posTop + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight * 4))
         posTop += printVars.cellHeight * 4
+        cellFont.Dispose()
 
         posTop += 30
 
@@ -305,6 +309,7 @@ Partial Public Class frmMain
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
+        scopeImage.Dispose()
 
     End Sub
 
@@ -428,6 +433,7 @@ Partial Public Class frmMain
             IO.File.WriteAllBytes(filePath, fileBytes)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End Try
 
         FileList_AddNewEntry(filePath)
