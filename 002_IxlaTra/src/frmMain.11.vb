@@ -103,6 +103,7 @@ Partial Public Class frmMain
             IO.File.WriteAllBytes(SaveFilePath, FileNameBuf2)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End Try
 
         FileList_AddNewEntry(SaveFilePath)
@@ -220,6 +221,9 @@ Partial Public Class frmMain
             image.Save(SaveFilePath, Imaging.ImageFormat.Bmp)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        Finally
+            image.Dispose()
         End Try
 
         FileList_AddNewEntry(SaveFilePath)
@@ -337,7 +341,7 @@ Partial Public Class frmMain
             End While
 
             'We've read the bytes for this scope frame now remove them from the ring buffer
-            SerialPortData.Remove(0, 65120)
+            SerialPortData.Remove(0, 65119)
             Try
                 ScopeWriter = New BinaryWriter(New FileStream(FilePath & "\" & ScopeFileName, FileMode.Create))
             Catch ex As Exception
