@@ -6,6 +6,12 @@ Partial Public Class frmMain
 
 #Region "Print a Trace"
 
+    ' Frees the handle that GetHbitmap makes. Mono's gdi32 (libgdiplus) has no DeleteObject, so
+    ' it is called only outside Mono.
+    <System.Runtime.InteropServices.DllImport("gdi32.dll", EntryPoint:="DeleteObject")>
+    Private Shared Function DeletePrintHbitmap(ByVal hObject As IntPtr) As Boolean
+    End Function
+
     ''' <summary>
     ''' Prints the report title, the pass/fail mark and the "General Information" table. The field
     ''' text comes from the primary trace's header, but the pass/fail mark comes from
@@ -64,6 +70,7 @@ Partial Public Class frmMain
         ' margin width, plus 7 for padding. It is written back through printVars, so sections
         ' printed later see it too.
         printVars.cellHeight = CInt(e.Graphics.MeasureString(s(0), printVars.printFont, e.MarginBounds.Width).Height + 7)
+        Dim cellFont As New Font(printVars.printFont, FontStyle.Regular)
 
         ' draw the image if available
         If OTDR.ScopeTab.ScopeImage.Image IsNot Nothing Then
@@ -84,16 +91,28 @@ Partial Public Class frmMain
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, topMargin, 300, 228))
             ElseIf imageWidth = 240 And imageHeight = 228 Then
                 Dim imgray As New Bitmap(240, 220)
-                Graphics.FromImage(imgray).DrawImage(img, 0, 0, imgray.Width, imgray.Height)
-                Dim display As Image = Image.FromHbitmap(imgray.GetHbitmap())
+                Using g As Graphics = Graphics.FromImage(imgray)
+                    g.DrawImage(img, 0, 0, imgray.Width, imgray.Height)
+                End Using
+                Dim hBmp As IntPtr = imgray.GetHbitmap()
+                Dim display As Image = Image.FromHbitmap(hBmp)
                 e.Graphics.DrawImage(display, e.MarginBounds.Right - 274, topMargin)
+                display.Dispose()
+                If Type.GetType("Mono.Runtime") Is Nothing Then DeletePrintHbitmap(hBmp)
+                imgray.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, topMargin, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, topMargin, 300, 228))
             Else
                 Dim imgray As New Bitmap(296, 220)
-                Graphics.FromImage(imgray).DrawImage(img, 0, 0, imgray.Width, imgray.Height)
-                Dim display As Image = Image.FromHbitmap(imgray.GetHbitmap())
+                Using g As Graphics = Graphics.FromImage(imgray)
+                    g.DrawImage(img, 0, 0, imgray.Width, imgray.Height)
+                End Using
+                Dim hBmp As IntPtr = imgray.GetHbitmap()
+                Dim display As Image = Image.FromHbitmap(hBmp)
                 e.Graphics.DrawImage(display, e.MarginBounds.Right - 300, topMargin)
+                display.Dispose()
+                If Type.GetType("Mono.Runtime") Is Nothing Then DeletePrintHbitmap(hBmp)
+                imgray.Dispose()
                 e.Graphics.FillRectangle(Brushes.White, New Rectangle(e.MarginBounds.Right, topMargin, 10, 250))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Right - 300, topMargin, 300, 228))
             End If
@@ -102,7 +121,7 @@ Partial Public Class frmMain
             ' draw the first four rows
             For i As Short = 0 To 3
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, topMargin, e.MarginBounds.Right - e.MarginBounds.Left - 300, printVars.cellHeight))
-                e.Graphics.DrawString(s(i), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, topMargin + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, printVars.cellHeight))
+                e.Graphics.DrawString(s(i), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, topMargin + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, printVars.cellHeight))
                 topMargin += printVars.cellHeight
             Next
 
@@ -111,9 +130,9 @@ Partial Public Class frmMain
             For i As Short = 4 To 10 Step +2
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, topMargin, CInt(fifthRight - 150), printVars.cellHeight))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(CInt(e.MarginBounds.Left + fifthRight - 150), topMargin, CInt(fifthRight - 150), printVars.cellHeight))
-                e.Graphics.DrawString(s(i), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2 - 0, topMargin + 3, fifthRight - 150, printVars.cellHeight))
+                e.Graphics.DrawString(s(i), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2 - 0, topMargin + 3, fifthRight - 150, printVars.cellHeight))
                 leftMargin = CInt(leftMargin + fifthRight - 150)
-                e.Graphics.DrawString(s(i + 1), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + fifthRight - 150 + 2, topMargin + 3, fifthRight - 150, printVars.cellHeight))
+                e.Graphics.DrawString(s(i + 1), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + fifthRight - 150 + 2, topMargin + 3, fifthRight - 150, printVars.cellHeight))
                 leftMargin = e.MarginBounds.Left
                 topMargin += printVars.cellHeight
             Next
@@ -122,7 +141,7 @@ Partial Public Class frmMain
             ' The notes box is three rows tall. Text that overflows it is not carried to another
             ' row.
             e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, topMargin, e.MarginBounds.Right - e.MarginBounds.Left - 300, printVars.cellHeight * 3 - 3))
-            e.Graphics.DrawString(OTDR.Graph.PrimaryTrace.Header.Notes, New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, topMargin + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, printVars.cellHeight * 3 - 3))
+            e.Graphics.DrawString(OTDR.Graph.PrimaryTrace.Header.Notes, cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, topMargin + 3, e.MarginBounds.Right - e.MarginBounds.Left - 300, printVars.cellHeight * 3 - 3))
 
             topMargin += printVars.cellHeight * 3 - 5
             printVars.cursor.Y = topMargin + 23
@@ -130,7 +149,7 @@ Partial Public Class frmMain
             ' print the first two rows vertical ,eg: company,customer
             For i As Short = 0 To 1
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, topMargin, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight))
-                e.Graphics.DrawString(s(i), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, topMargin + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight))
+                e.Graphics.DrawString(s(i), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, topMargin + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight))
                 topMargin += printVars.cellHeight
             Next
 
@@ -139,15 +158,15 @@ Partial Public Class frmMain
             For i As Short = 2 To 10 Step +2
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, topMargin, CInt(fifthRight), printVars.cellHeight))
                 e.Graphics.DrawRectangle(Pens.Black, New Rectangle(CInt(e.MarginBounds.Left + fifthRight), topMargin, CInt(fifthRight), printVars.cellHeight))
-                e.Graphics.DrawString(s(i), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2 - 0, topMargin + 3, fifthRight, printVars.cellHeight))
+                e.Graphics.DrawString(s(i), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2 - 0, topMargin + 3, fifthRight, printVars.cellHeight))
                 leftMargin = CInt(leftMargin + fifthRight)
-                e.Graphics.DrawString(s(i + 1), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + fifthRight + 2, topMargin + 3, fifthRight, printVars.cellHeight))
+                e.Graphics.DrawString(s(i + 1), cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + fifthRight + 2, topMargin + 3, fifthRight, printVars.cellHeight))
                 leftMargin = e.MarginBounds.Left
                 topMargin += printVars.cellHeight
             Next
 
             e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, topMargin, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight * 3))
-            e.Graphics.DrawString(OTDR.Graph.PrimaryTrace.Header.Notes, New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, topMargin + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight * 3))
+            e.Graphics.DrawString(OTDR.Graph.PrimaryTrace.Header.Notes, cellFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, topMargin + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight * 3))
 
             topMargin += printVars.cellHeight * 3 - 5
 
@@ -158,6 +177,7 @@ Partial Public Class frmMain
         printVars.cursor.Y = topMargin
 
         printVars.printed.header = True
+        cellFont.Dispose()
 
     End Sub
 
