@@ -294,6 +294,7 @@ Partial Public Class frmMain
         If graph_image Is Nothing Then graph_image = OTDR.Graph.GraphControl.MasterPane.GetImage()
         ' Draw graph
         e.Graphics.DrawImage(graph_image, e.MarginBounds.Left, printVars.cursor.Y, printVars.pageWidth, graph_height)
+        graph_image.Dispose()
         ' The border is drawn after the image so the image does not cover it.
         e.Graphics.DrawRectangle(Pens.Black, e.MarginBounds.Left, printVars.cursor.Y, printVars.pageWidth, graph_height)
 
