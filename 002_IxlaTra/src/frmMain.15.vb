@@ -186,7 +186,7 @@ Partial Public Class frmMain
         STANDARD_1G_LX_OMX = New TestStandardClass()
         STANDARD_1G_LX_OMX.Name = "1G-LX OMx"
         STANDARD_1G_LX_OMX.maxLength.SetAndEnable(0.55)                'km
-        STANDARD_1G_LX_OMX.maxLinkLossAt850.SetAndEnable(2.3)          'dB
+        STANDARD_1G_LX_OMX.maxLinkLossAt1300.SetAndEnable(2.3)          'dB
 
         '10G-S OM3
         STANDARD_10G_S_OM3 = New TestStandardClass()
