@@ -65,7 +65,7 @@ Partial Public Class frmMain
             End While
 
             FileData = SerialPortData.Read(0, FileSize)
-            SerialPortData.Remove(0, FileSize)
+            SerialPortData.Remove(0, FileSize - 1)
 
             ' The name field sits 1056 bytes before the end of each record and holds up to 16
             ' characters, ending early at the first zero byte. The record must be at least 1056
@@ -176,12 +176,14 @@ Partial Public Class frmMain
             Dim Appendix = 0
             Dim BaseName As String = SubDir
 
-            ' On a clash, " (n)" goes in front of the first dot of the name, counting from 0:
+            ' On a clash, " (n)" goes in front of the first dot of the name, or at its end when it
+            ' has none, counting from 0:
             ' "T1.x" becomes "T1 (0).x.TRC", then "T1 (1).x.TRC".
             While IO.File.Exists(SaveName)
                 SubDir = BaseName
                 GenericChar = Appendix.ToString
                 Dim DotIndex As Integer = SubDir.IndexOf(".")
+                If DotIndex < 0 Then DotIndex = SubDir.Length
                 SubDir = SubDir.Insert(DotIndex, " (")
                 SubDir = SubDir.Insert(DotIndex + 2, New String(GenericChar))
                 SubDir = SubDir.Insert(DotIndex + GenericChar.Length + 2, ")")
@@ -255,7 +257,7 @@ Partial Public Class frmMain
         Dim FileCount As Integer = SerialPortData.Read(0)
         SerialPortData.Remove(0)
 
-        For i As Integer = 0 To 99
+        For i As Integer = 0 To FileCount - 1
             Me.Invoke(New UpdateConnectionToolTip_Delegate2(AddressOf UpdateConnectionToolTip2), New Object() {My.Resources.str_Downloading_scope_file & " " & (i + 1).ToString & " " & My.Resources.str_of & " " & FileCount.ToString & " to " & FileDirectory, TSB_ConnectionStatus.Bounds.X - 50, TSB_ConnectionStatus.Bounds.Y + 30, 20000})
 
             While SerialPortData.GetWriteIndex < 54912
@@ -427,7 +429,7 @@ Partial Public Class frmMain
                 TempIndex += 1
             End While
 
-            SerialPortData.Remove(0, 65120)
+            SerialPortData.Remove(0, 65119)
 
             Try
                 BinWriter = New IO.BinaryWriter(New System.IO.FileStream(SavePath & "\" & Name, IO.FileMode.Create))
