@@ -15,7 +15,7 @@ Partial Public Class frmMain
 
         'The instrument header occupies the last 1056 bytes of the file
         Dim Offset As Object = FileSize - 1056
-        Dim SaveFile As New StreamWriter(NewFilePath, False)
+        Using SaveFile As New StreamWriter(NewFilePath, False)
 
         Dim DataByte(15) As Char
 
@@ -37,7 +37,7 @@ Partial Public Class frmMain
             DataByte(I) = ChrW(FileData(I + Offset))
         Next
         Dim Name As String = New String(DataByte)
-        Name.Trim()
+        Name = Name.Trim()
 
 
         SaveFile.WriteLine("[Name]")
@@ -123,9 +123,9 @@ Partial Public Class frmMain
         Year = FileData(Offset + 36)
         Dim TimeStamp As Date
         Try
-            ' The string is parsed with the current culture's date order and the year is a single
+            ' The string is parsed in month/day/year order with the invariant culture and the year is a single
             ' byte; any parse failure falls back to the current time so the file is still written.
-            TimeStamp = Date.Parse(Month.ToString & "/" & Day.ToString & "/" & Year.ToString & " " & Hour.ToString & ":" & Minute.ToString)
+            TimeStamp = Date.Parse(Month.ToString & "/" & Day.ToString & "/" & Year.ToString & " " & Hour.ToString & ":" & Minute.ToString, System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             TimeStamp = Now
         End Try
@@ -138,7 +138,7 @@ Partial Public Class frmMain
         'Decoded Sample Data
         Dim Data As Integer
         SaveFile.WriteLine("[TraceData]")
-        For I As Integer = 0 To NumberOfPoints
+        For I As Integer = 0 To NumberOfPoints - 1
             Data = FileData(I * 2 + 8) : Data = Data << 8
             Data = Data Or FileData(I * 2 + 9)
             SaveFile.WriteLine(Data)
@@ -150,13 +150,13 @@ Partial Public Class frmMain
         For I As Integer = 0 To 99
             ' Notes are at most 100 bytes and end at the first 255 byte.
             If FileData(Offset + 100 + I) = 255 Then
-                DataByteArray(I) = ChrW(0)
+                Array.Resize(DataByteArray, I)
                 Exit For
             End If
             DataByteArray(I) = ChrW(FileData(Offset + 100 + I))
         Next
         Dim HeaderNotes As New String(DataByteArray)
-        HeaderNotes.Trim()
+        HeaderNotes = HeaderNotes.Trim()
 
         SaveFile.WriteLine("[Header_Notes]")
         SaveFile.WriteLine(HeaderNotes)
@@ -164,6 +164,7 @@ Partial Public Class frmMain
         SaveFile.WriteLine("[/OVXA Trace File]")
 
         SaveFile.Close()
+        End Using
     End Sub
 
     ''' <summary>
@@ -175,7 +176,7 @@ Partial Public Class frmMain
         Dim OVXTrace As New NXGNTrace8k
         ' An existing file at this path is overwritten, unlike the OVXA path, which picks a unique
         ' name.
-        Dim SaveFile As New StreamWriter(NewFilePath, False)
+        Using SaveFile As New StreamWriter(NewFilePath, False)
 
         Dim TwoByteValue As UInt16
         For I As UInt16 = 0 To 4063
@@ -199,7 +200,7 @@ Partial Public Class frmMain
 
         'Find the first occurance of the '.' symbol
         Dim ClassName As String = "Error"
-        For I As Integer = 0 To 15
+        For I As Integer = 0 To 12
             If FiberNumber(I) = 46 Then
                 'Name contains a period; 3 digits follow; record them...
                 ClassName = ChrW(FiberNumber(I + 1)) & ChrW(FiberNumber(I + 2)) & ChrW(FiberNumber(I + 3))
@@ -252,7 +253,7 @@ Partial Public Class frmMain
         Dim TimeStamp As Date
         Try
             ' Same parse and fallback to the current time as the OVXA path.
-            TimeStamp = Date.Parse(OVXTrace.Month.ToString & "/" & OVXTrace.Day.ToString & "/" & OVXTrace.Year.ToString & " " & OVXTrace.Hour.ToString & ":" & OVXTrace.Minute.ToString)
+            TimeStamp = Date.Parse(OVXTrace.Month.ToString & "/" & OVXTrace.Day.ToString & "/" & OVXTrace.Year.ToString & " " & OVXTrace.Hour.ToString & ":" & OVXTrace.Minute.ToString, System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             TimeStamp = Now
         End Try
@@ -347,6 +348,7 @@ Partial Public Class frmMain
         SaveFile.WriteLine("[/Header_FiberID]")
 
         SaveFile.Close()
+        End Using
 
     End Sub
 
