@@ -244,6 +244,7 @@ Partial Public Class frmMain
         If OTDR.Graph.Cursors(0).Active Then
             ' Index must stay below NPts, because it is used directly as a point index below.
             If OTDR.Graph.Cursors(0).Index >= OTDR.Graph.PrimaryTrace.ZedGraph.CurveItem.NPts Then OTDR.Graph.Cursors(0).Index = OTDR.Graph.PrimaryTrace.ZedGraph.CurveItem.NPts - 1
+            If OTDR.Graph.Cursors(1).Index >= OTDR.Graph.PrimaryTrace.ZedGraph.CurveItem.NPts Then OTDR.Graph.Cursors(1).Index = OTDR.Graph.PrimaryTrace.ZedGraph.CurveItem.NPts - 1
             If OTDR.Graph.Cursors(0).Index > OTDR.Graph.Cursors(1).Index Then OTDR.Graph.Cursors(1).Index = OTDR.Graph.Cursors(0).Index
         Else
             If OTDR.Graph.Cursors(1).Index >= OTDR.Graph.PrimaryTrace.ZedGraph.CurveItem.NPts Then OTDR.Graph.Cursors(1).Index = OTDR.Graph.PrimaryTrace.ZedGraph.CurveItem.NPts - 1
