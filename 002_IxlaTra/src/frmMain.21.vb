@@ -249,7 +249,7 @@ Partial Public Class frmMain
             OTDR.Graph.GraphControl.GraphPane.AddCurve(OTDR.Graph.PrimaryTrace.FilePath, OTDR.Graph.PrimaryTrace.ZedGraph.PointList, PrimaryTraceColor, ZedGraph.SymbolType.Default)
             OTDR.Map.GraphControl.GraphPane.AddCurve(OTDR.Graph.PrimaryTrace.FilePath, OTDR.Graph.PrimaryTrace.ZedGraph.PointList, PrimaryTraceColor, ZedGraph.SymbolType.Default)
             OTDR.Graph.PrimaryTrace.ZedGraph.CurveItem = OTDR.Graph.GraphControl.GraphPane.CurveList(OTDR.Graph.PrimaryTrace.FilePath)
-            OTDR.Graph.PrimaryTrace.Map.CurveItem = OTDR.Graph.GraphControl.GraphPane.CurveList(OTDR.Graph.PrimaryTrace.FilePath)
+            OTDR.Graph.PrimaryTrace.Map.CurveItem = OTDR.Map.GraphControl.GraphPane.CurveList(OTDR.Graph.PrimaryTrace.FilePath)
             OTDR.Graph.Cursors(0).AddToGraph()
             OTDR.Graph.Cursors(1).AddToGraph()
             OTDR.MeasurementTab.UpdateFromTrace(OTDR.Graph.PrimaryTrace)
@@ -322,6 +322,7 @@ DONE:
                 Return True
             End If
         End If
+        Return MyBase.ProcessCmdKey(msg, keyData)
     End Function
 #End Region
 #Region "ListView"
@@ -411,7 +412,7 @@ DONE:
     ''' </summary>
     Public Function CalculateSpliceLoss(ByVal Index As Integer, ByRef err As String) As Double
         err = ""
-        If Index - Me.OTDR.Graph.ActiveCursor.SpliceZones(0).EndPoints(0).CursorOffset < 0 Or Index + Me.OTDR.Graph.ActiveCursor.SpliceZones(1).EndPoints(1).CursorOffset > Me.OTDR.Graph.PrimaryTrace.ZedGraph.PointList.Count - 1 Then
+        If Index + Me.OTDR.Graph.ActiveCursor.SpliceZones(0).EndPoints(0).CursorOffset < 0 Or Index + Me.OTDR.Graph.ActiveCursor.SpliceZones(1).EndPoints(1).CursorOffset > Me.OTDR.Graph.PrimaryTrace.ZedGraph.PointList.Count - 1 Then
             err = "N/A"
             Return 0.0
         End If
