@@ -35,6 +35,7 @@ Partial Public Class frmMain
                 ' False overwrites any existing file. Each line is "x,y", with X to four decimals
                 ' and Y to three.
                 myStream = My.Computer.FileSystem.OpenTextFileWriter(SaveFileDialog1.FileName, False)
+                Using myStream
 
                 For counter = 0 To OTDR.Graph.PrimaryTraceCurve.NPts - 1
                     Dim a, b As Double
@@ -44,9 +45,10 @@ Partial Public Class frmMain
                 Next
 
                 myStream.Close()
+                End Using
 
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, My.Resources.str_Warning)
             End Try
         End If
 
@@ -486,26 +488,26 @@ Partial Public Class frmMain
                 End If
                 If OSAFileData.Min(channel) = -99.99 Then
                     Stats.Rows(6).Cells(1).Value = "N/A"
-                ElseIf OSAFileData.Min(channel - 1) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
-                    Stats.Rows(6).Cells(1).Value = "Low" & " (" & OSAFileData.Min(channel - 1).ToString("f2") & ")"
+                ElseIf OSAFileData.Min(channel) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
+                    Stats.Rows(6).Cells(1).Value = "Low" & " (" & OSAFileData.Min(channel).ToString("f2") & ")"
                 Else
-                    Stats.Rows(6).Cells(1).Value = OSAFileData.Min(channel - 1).ToString("f2")
+                    Stats.Rows(6).Cells(1).Value = OSAFileData.Min(channel).ToString("f2")
                 End If
 
                 If OSAFileData.Max(channel) = -99.99 Then
                     Stats.Rows(4).Cells(1).Value = "N/A"
-                ElseIf OSAFileData.Max(channel - 1) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
-                    Stats.Rows(4).Cells(1).Value = "Low" & " (" & OSAFileData.Max(channel - 1).ToString("f2") & ")"
+                ElseIf OSAFileData.Max(channel) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
+                    Stats.Rows(4).Cells(1).Value = "Low" & " (" & OSAFileData.Max(channel).ToString("f2") & ")"
                 Else
-                    Stats.Rows(4).Cells(1).Value = OSAFileData.Max(channel - 1).ToString("f2")
+                    Stats.Rows(4).Cells(1).Value = OSAFileData.Max(channel).ToString("f2")
                 End If
 
                 If OSAFileData.Avg(channel) = -99.99 Then
                     Stats.Rows(7).Cells(1).Value = "N/A"
-                ElseIf OSAFileData.Avg(channel - 1) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
-                    Stats.Rows(7).Cells(1).Value = "Low" & " (" & OSAFileData.Avg(channel - 1).ToString("f2") & ")"
+                ElseIf OSAFileData.Avg(channel) < OSA_Graph.GraphPane.YAxis.Scale.Min Then
+                    Stats.Rows(7).Cells(1).Value = "Low" & " (" & OSAFileData.Avg(channel).ToString("f2") & ")"
                 Else
-                    Stats.Rows(7).Cells(1).Value = OSAFileData.Avg(channel - 1).ToString("f2")
+                    Stats.Rows(7).Cells(1).Value = OSAFileData.Avg(channel).ToString("f2")
                 End If
 
             End If
@@ -606,7 +608,7 @@ Partial Public Class frmMain
         Next
 
         ' Power Level (saved as power low = 0, high = 1)
-        If CByte(StreamFromOSAFile.ReadByte) = 1 Then OSAFileData.HighPowerFlag = True Else OSAFileData.HighPowerFlag = False
+        If StreamFromOSAFile.ReadByte = 1 Then OSAFileData.HighPowerFlag = True Else OSAFileData.HighPowerFlag = False
 
         ' Resolution (Low = 0, otherwise High)
         If StreamFromOSAFile.ReadByte <> 0 Then OSAFileData.HighResFlag = True Else OSAFileData.HighResFlag = False
