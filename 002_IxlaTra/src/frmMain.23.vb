@@ -644,7 +644,7 @@ Partial Public Class frmMain
 
         'Do Loop to get the Min, Max, and Avgs
         For index As Integer = 1 To 88
-            If index <= 17 Then
+            If index <= 18 Then
                 dataBlockLength = fStream.ReadByte
                 dataBlockLength <<= 8
                 dataBlockLength = (dataBlockLength Or fStream.ReadByte)
@@ -714,7 +714,7 @@ Partial Public Class frmMain
         t_graphic.Bar.Fill = New Fill(Color.LightGray, Color.Black)
 
         OSA_Graph.GraphPane.XAxis.Scale.Min = 0
-        OSA_Graph.GraphPane.XAxis.Scale.Max = 18
+        OSA_Graph.GraphPane.XAxis.Scale.Max = 19
         OSA_Graph.GraphPane.YAxis.Scale.Min = -50
         OSA_Graph.GraphPane.YAxis.Scale.Max = 10
 
