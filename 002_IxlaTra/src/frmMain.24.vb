@@ -554,6 +554,9 @@ Partial Public Class frmMain
             End If
         Next Index
 
+        If OSATiltDataList.Count < 2 Then
+            Exit Sub
+        End If
         OSALineDataList = OSATiltDataList.LinearRegression(OSATiltDataList, OSATiltDataList.Count)
         ' The step between the first two fitted points is repeated once to extend the line; this
         ' needs at least two fitted points.
