@@ -34,6 +34,7 @@ Partial Public Class frmMain
 
 		Dim CurrentGraphic As Graphics
 		CurrentGraphic = Me.CreateGraphics
+		CurrentGraphic.Dispose()
 
 		If OSAFileData.NumChannels = 18 Then
 			Current_Font = Font_14
@@ -64,6 +65,8 @@ Partial Public Class frmMain
 
 			Catch ex As Exception
 
+			Finally
+				If img IsNot Nothing Then img.Dispose()
 			End Try
 
 		End If
@@ -74,7 +77,10 @@ Partial Public Class frmMain
 		y_curser = y_curser + 37
 
 		SB = New SolidBrush(Color.FromArgb(20, 60, 144))
-		e.Graphics.DrawString("OCA Certification Report", New Font("Microsoft Sans Serif", 16, FontStyle.Regular, GraphicsUnit.Point), SB, 20, y_curser)
+		Using TitleFont As New Font("Microsoft Sans Serif", 16, FontStyle.Regular, GraphicsUnit.Point)
+			e.Graphics.DrawString("OCA Certification Report", TitleFont, SB, 20, y_curser)
+		End Using
+		SB.Dispose()
 
 		' The table is filled here, before its columns and rows are read below. Moving this call
 		' after the drawing would print stale or empty data.
@@ -125,9 +131,11 @@ Partial Public Class frmMain
 			End If
 
 			Current_Rect = New Rectangle(Col_Locations(Current_Col), y_curser, Col_Widths(Current_Col), cell_height)
-			e.Graphics.FillRectangle(New SolidBrush(Color.LightGray), Current_Rect)
+			e.Graphics.FillRectangle(Brushes.LightGray, Current_Rect)
 			e.Graphics.DrawRectangle(Pens.Black, Current_Rect)
-			e.Graphics.DrawString(Header_TextLine, Current_Font, New SolidBrush(CurrentColumn.InheritedStyle.ForeColor), Current_Rect, oStringFormat)
+			Using TextBrush As New SolidBrush(CurrentColumn.InheritedStyle.ForeColor)
+				e.Graphics.DrawString(Header_TextLine, Current_Font, TextBrush, Current_Rect, oStringFormat)
+			End Using
 			Current_Col = Current_Col + 1
 		Next
 
@@ -135,9 +143,9 @@ Partial Public Class frmMain
 		' width ends it at 820. It is drawn separately because StatsExpanded has no notes column,
 		' so its rows are left empty for handwriting.
 		Current_Rect = New Rectangle(Col_Locations(6) + Col_Widths(6), y_curser, 270, cell_height)
-		e.Graphics.FillRectangle(New SolidBrush(Color.LightGray), Current_Rect)
+		e.Graphics.FillRectangle(Brushes.LightGray, Current_Rect)
 		e.Graphics.DrawRectangle(Pens.Black, Current_Rect)
-		e.Graphics.DrawString("Notes", Current_Font, New SolidBrush(Color.Black), Current_Rect, oStringFormat)
+		e.Graphics.DrawString("Notes", Current_Font, Brushes.Black, Current_Rect, oStringFormat)
 
 		' StatsExpanded must hold at least NumChannels rows, and every cell needs a Value, because
 		' ToString is called on it directly.
@@ -159,7 +167,10 @@ Partial Public Class frmMain
 				e.Graphics.DrawRectangle(Pens.Black, Current_Rect)
 				' Moves the text down one unit so it does not sit on the cell's top border.
 				Current_Rect.Y = Current_Rect.Y + 1
-				e.Graphics.DrawString(CurrentCell.Value.ToString, Current_Font, New SolidBrush(CurrentCell.InheritedStyle.ForeColor), Current_Rect, oStringFormat)
+				Using TextBrush As New SolidBrush(CurrentCell.InheritedStyle.ForeColor)
+					e.Graphics.DrawString(CurrentCell.Value.ToString, Current_Font, TextBrush, Current_Rect, oStringFormat)
+				End Using
+				SB.Dispose()
 				Current_Col = Current_Col + 1
 			Next
 
@@ -171,7 +182,11 @@ Partial Public Class frmMain
 			Current_Rect = New Rectangle(Col_Locations(6) + Col_Widths(6), y_curser, 270, cell_height)
 			e.Graphics.FillRectangle(SB, Current_Rect)
 			e.Graphics.DrawRectangle(Pens.Black, Current_Rect)
+			SB.Dispose()
 		Next
+
+		Font_10.Dispose()
+		Font_14.Dispose()
 
 		' Everything goes on one page. Rows that run past the bottom margin are not carried over
 		' to another page.
@@ -311,7 +326,9 @@ Partial Public Class frmMain
 				TLS_Command_ComboBox.SelectedIndex = 8 Or
 				TLS_Command_ComboBox.SelectedIndex = 9 Or
 				TLS_Command_ComboBox.SelectedIndex = 12 Or
-				TLS_Command_ComboBox.SelectedIndex = 13 Then
+				TLS_Command_ComboBox.SelectedIndex = 13 Or
+				TLS_Command_ComboBox.SelectedIndex = 14 Or
+				TLS_Command_ComboBox.SelectedIndex = 15 Then
 			'nextchannel
 			'previouschannel
 			'enablelaser
