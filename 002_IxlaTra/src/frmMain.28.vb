@@ -10,6 +10,10 @@ Partial Public Class frmMain
         Dim LineBreak As Integer = 0
         Dim LineStart As Integer = 0
         Dim interrupt As Boolean
+        Dim fromScript As Integer = 1
+        If TextBoxToRun.Equals(TLS_Sub1_TextBox) Then fromScript = 2
+        If TextBoxToRun.Equals(TLS_Sub2_TextBox) Then fromScript = 3
+        If TextBoxToRun.Equals(TLS_Sub3_TextBox) Then fromScript = 4
 
         ' interrupt is set only when a line asks to run this same box again, and the loop then
         ' restarts at the first line. It is never cleared, so from then on the script repeats, and
@@ -27,10 +31,19 @@ Partial Public Class frmMain
                 Dim curLine As String = script.Substring(LineStart, LineBreak - LineStart)
                 'update script box
                 Me.Invoke(New UpdateScriptTextHighlight_Delegate(AddressOf UpdateScriptTextHighlight), TextBoxToRun, LineBreak, LineStart)
-                ' This caller always passes 1 as fromScript, so only RunScript1 returns True here.
-                ' RunSub1 to RunSub3 run their box inline on this thread and then come back to the
-                ' next line.
-                If TLS_ParseLine(curLine, 1) Then
+                ' This caller passes the number of its own box as fromScript, so only a line that
+                ' runs this same box returns True here. Lines that run another box run it inline
+                ' on this thread and then come back to the next line. A line with a malformed or
+                ' out-of-range argument is skipped.
+                Dim runAgain As Boolean = False
+                Try
+                    runAgain = TLS_ParseLine(curLine, fromScript)
+                Catch ex As FormatException
+                Catch ex As ArgumentOutOfRangeException
+                Catch ex As OverflowException
+                Catch ex As IndexOutOfRangeException
+                End Try
+                If runAgain Then
                     interrupt = True
                     Exit Do
                 End If
@@ -44,11 +57,13 @@ Partial Public Class frmMain
             Loop
         Loop Until interrupt = False
         If TextBoxToRun.Equals(TLS_Script_TextBox) Then
-            TLS_Script_TextBox.ReadOnly = False
-            TLS_Sub1_TextBox.ReadOnly = False
-            TLS_Sub2_TextBox.ReadOnly = False
-            TLS_Sub3_TextBox.ReadOnly = False
-            TLS_RunScript_Button.Text = "Run Script"
+            Me.Invoke(New MethodInvoker(Sub()
+                                            TLS_Script_TextBox.ReadOnly = False
+                                            TLS_Sub1_TextBox.ReadOnly = False
+                                            TLS_Sub2_TextBox.ReadOnly = False
+                                            TLS_Sub3_TextBox.ReadOnly = False
+                                            TLS_RunScript_Button.Text = "Run Script"
+                                        End Sub))
         End If
     End Sub
     Public Sub RunScript(ByVal TextBoxToRun As TextBox)
@@ -59,8 +74,9 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' KeyPress fires before the typed character reaches Text, so each save holds the text as it
-    ''' was before this key. Every key rewrites the whole file.
+    ''' KeyPress fires before the typed character reaches Text, so this save holds the text as it
+    ''' was before this key; TLS_ScriptBoxes_TextChanged saves again once the change is in Text.
+    ''' Every key rewrites the whole file.
     ''' </summary>
     Public Sub TLS_Script_TextBox_TextChanged(sender As Object, e As KeyPressEventArgs) Handles TLS_Script_TextBox.KeyPress
         ''automatically save scripts when the text is changed
@@ -77,6 +93,10 @@ Partial Public Class frmMain
     Public Sub TLS_Sub3_TextBox_TextChanged(sender As Object, e As KeyPressEventArgs) Handles TLS_Sub3_TextBox.KeyPress
         ''automatically save scripts when the text is changed
         SaveScripts(LastScriptPath)
+    End Sub
+    Private Sub TLS_ScriptBoxes_TextChanged(sender As Object, e As EventArgs) Handles TLS_Script_TextBox.TextChanged, TLS_Sub1_TextBox.TextChanged, TLS_Sub2_TextBox.TextChanged, TLS_Sub3_TextBox.TextChanged
+        ''save after user edits, once the change is in Text
+        If DirectCast(sender, TextBox).Modified Then SaveScripts(LastScriptPath)
     End Sub
     ''' <summary>
     ''' File layout: "[script]", its lines, a blank line, then "[sub1]" and the same for sub2,
@@ -118,7 +138,7 @@ Partial Public Class frmMain
     End Sub
     ''' <summary>
     ''' Text before "[script]" is skipped. Blank lines in the first three sections are dropped on
-    ''' load, while the "[sub3]" section is read raw, keeping its blank lines and final CR LF.
+    ''' load, while the "[sub3]" section is read raw, keeping its blank lines but not its final CR LF.
     ''' </summary>
     Public Sub LoadScripts(filepath As String)
         Dim filestream As New StreamReader(filepath)           'throws exception if file does not exist
@@ -129,11 +149,11 @@ Partial Public Class frmMain
         Dim tempstring As String
         line = ""
         'find the start of the scripts
-        Do While Not line = "[script]"
+        Do While line IsNot Nothing AndAlso Not line = "[script]"
             line = filestream.ReadLine
         Loop
         line = ""
-        Do While Not line = "[sub1]"
+        Do While line IsNot Nothing AndAlso Not line = "[sub1]"
             ' This also drops the blank separator line that SaveScripts writes before each marker.
             If Not line = "" Then
                 Script1 = Script1 + line
@@ -143,7 +163,7 @@ Partial Public Class frmMain
         Loop
         TLS_Script_TextBox.Text = Script1
         line = ""
-        Do While Not line = "[sub2]"
+        Do While line IsNot Nothing AndAlso Not line = "[sub2]"
             If Not line = "" Then
                 Script2 = Script2 + line
                 Script2 = Script2 + vbCrLf
@@ -152,7 +172,7 @@ Partial Public Class frmMain
         Loop
         TLS_Sub1_TextBox.Text = Script2
         line = ""
-        Do While Not line = "[sub3]"
+        Do While line IsNot Nothing AndAlso Not line = "[sub3]"
             If Not line = "" Then
                 Script3 = Script3 + line
                 Script3 = Script3 + vbCrLf
@@ -162,6 +182,7 @@ Partial Public Class frmMain
         TLS_Sub2_TextBox.Text = Script3
         'read the rest of the file
         tempstring = filestream.ReadToEnd
+        If tempstring.EndsWith(vbCrLf) Then tempstring = tempstring.Substring(0, tempstring.Length - 2)
         TLS_Sub3_TextBox.Text = tempstring
         filestream.Close()
     End Sub
