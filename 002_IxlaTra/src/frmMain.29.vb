@@ -214,6 +214,7 @@ Partial Public Class frmMain
 
             ' Same thresholds as dBmToWatt. Keep the two in step or the label will not match the
             ' scaled number. For example, -30 dBm is shown as 1 uW.
+            Dim dBmValue As Double = value
             If isOrl = True Then
                 If value < -40 Then
                     unit = "nW"
@@ -253,7 +254,7 @@ Partial Public Class frmMain
             Dim strRelativeValue As String
             ' -327.68 is Short.MinValue / 100, the marker for no reading; both texts then show
             ' dashes.
-            If (value = -327.68) Or (value = 327.68) Then
+            If (dBmValue = -327.68) Or (dBmValue = 327.68) Then
                 strValue = "-----------------"
                 strRelativeValue = "-----------------"
             Else
@@ -269,10 +270,10 @@ Partial Public Class frmMain
                 If (refValid = False) Or (relativeValue = -327.68 Or relativeValue = 327.68) Then
                     strRelativeValue = "N/A"
                 Else
-                    If ((value - relativeValue) >= 0) Then
-                        strRelativeValue = "+" & Format(value - relativeValue, "00.00").ToString() & " dB"
+                    If ((dBmValue - relativeValue) >= 0) Then
+                        strRelativeValue = "+" & Format(dBmValue - relativeValue, "00.00").ToString() & " dB"
                     Else
-                        strRelativeValue = Format(value - relativeValue, "00.00").ToString() & " dB"
+                        strRelativeValue = Format(dBmValue - relativeValue, "00.00").ToString() & " dB"
                     End If
                 End If
             End If
@@ -701,8 +702,8 @@ Partial Public Class frmMain
         SaveFileDialog1.InitialDirectory = My.Settings.FileDirectory
 
         If SaveFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            Dim writer As StreamWriter = Nothing
             Try
-                Dim writer As StreamWriter
                 writer = My.Computer.FileSystem.OpenTextFileWriter(SaveFileDialog1.FileName, False)
                 ' Six header fields, matching the six fields written per row below.
                 writer.WriteLine(My.Resources.str_Filename & "," & My.Resources.str_Test_Date & "," & My.Resources.str_Wavelength & ",Absolute(dBm),Relative(dB),Reference(dBm)")
@@ -753,7 +754,9 @@ Partial Public Class frmMain
                 Next
                 writer.Close()
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, My.Resources.str_Error, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Finally
+                If writer IsNot Nothing Then writer.Close()
             End Try
         End If
 
