@@ -99,9 +99,6 @@ Partial Public Class frmMain
             If info.Attributes.HasFlag(IO.FileAttributes.Hidden) Then
                 Continue For
             End If
-            If info.Attributes.HasFlag(IO.FileAttributes.Archive) Then
-                Continue For
-            End If
             If info.Attributes.HasFlag(IO.FileAttributes.Compressed) Then
                 Continue For
             End If
@@ -109,9 +106,6 @@ Partial Public Class frmMain
                 Continue For
             End If
             If info.Attributes.HasFlag(IO.FileAttributes.Offline) Then
-                Continue For
-            End If
-            If info.Attributes.HasFlag(IO.FileAttributes.ReadOnly) Then
                 Continue For
             End If
             If info.Attributes.HasFlag(IO.FileAttributes.System) Then
@@ -327,6 +321,8 @@ Partial Public Class frmMain
                 'create file class
                 Dim Trace As New OTDR_Trace_Class(filepath)
                 If Not Trace.Load Then
+                    done += 1
+                    BackgroundWorker_UpdateFileList.ReportProgress(CInt(done * 100L \ Math.Max(totalFiles, 1)), New Integer() {done, totalFiles})
                     Continue For
                 End If
                 Trace.DeterminePassFail()
@@ -393,7 +389,7 @@ Partial Public Class frmMain
             ' Scan was cancelled - do nothing
         Else
             'Load info from result
-            Dim collectionOfFiles As Collection = TryCast(e.Result, Collection)
+            Dim collectionOfFiles As Collection = If(e.Error Is Nothing, TryCast(e.Result, Collection), Nothing)
             ' A missing result is treated as an empty collection, so the list is still cleared.
             If collectionOfFiles Is Nothing Then
                 collectionOfFiles = New Collection()
@@ -678,6 +674,7 @@ Partial Public Class frmMain
     ''' Returns the first .PJT file in the working folder, or "" when there is none.
     ''' </summary>
     Public Function ProjectList_GetProjectFile() As String
+        If Not IO.Directory.Exists(My.Settings.FileDirectory) Then Return ""
         For Each item As String In IO.Directory.GetFiles(My.Settings.FileDirectory)
             If IO.Path.GetExtension(item).ToUpper = ".PJT" Then
                 Return item
