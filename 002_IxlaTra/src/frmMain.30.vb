@@ -15,7 +15,7 @@ Partial Public Class frmMain
         Select Case index
             Case 0
                 Return Color.FromArgb(255, 0, 0, 0)
-            Case 1
+            Case 1, 2
                 Return Color.FromArgb(255, 0, 0, 0)
             Case 3
                 Return Color.FromArgb(255, 0, 0, 0)
@@ -213,7 +213,7 @@ Partial Public Class frmMain
                 Return Color.FromArgb(255, 0, 0, 0)
             Case 100
                 Return Color.FromArgb(255, 0, 0, 0)
-            Case 101
+            Case 101, 102
                 Return Color.FromArgb(255, 0, 0, 0)
             Case 103
                 Return Color.FromArgb(255, 0, 0, 0)
