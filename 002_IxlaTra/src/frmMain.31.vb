@@ -197,6 +197,7 @@ Partial Public Class frmMain
                 TempChar(k) = ChrW(TempRand.Next(97, 122))
             Next
             Dim tempvalue As Integer = FileName.IndexOf(".")
+            If tempvalue < 0 Then tempvalue = FileName.Length
             FileName = FileName.Insert(tempvalue, "_")
             FileName = FileName.Insert(tempvalue + 1, New String(TempChar))
             FilePath = DirectoryPath & "\" & FileName & ".TRC"
@@ -277,12 +278,14 @@ Partial Public Class frmMain
                 SafeBaseStream = SerialPort1.BaseStream
             End If
 
-            Dim BaseStreamPosition = SerialPort1.BaseStream.Position
-            Dim tempbyte = SerialPort1.BaseStream.ReadByte()
-            SerialPort1.BaseStream.Position = BaseStreamPosition
-            tempbyte = SerialPort1.BaseStream.ReadByte()
-            SerialPort1.BaseStream.Position = BaseStreamPosition
-            tempbyte = SerialPort1.BaseStream.ReadByte()
+            If SerialPort1.BaseStream.CanSeek Then
+                Dim BaseStreamPosition = SerialPort1.BaseStream.Position
+                Dim tempbyte = SerialPort1.BaseStream.ReadByte()
+                SerialPort1.BaseStream.Position = BaseStreamPosition
+                tempbyte = SerialPort1.BaseStream.ReadByte()
+                SerialPort1.BaseStream.Position = BaseStreamPosition
+                tempbyte = SerialPort1.BaseStream.ReadByte()
+            End If
 
             NumBytesToRead = SerialPort1.BytesToRead
             ' Parsing waits until more than 1000 bytes are queued, and InBuffer holds at most
@@ -368,7 +371,7 @@ Partial Public Class frmMain
                 Do Until SerialPort1.BytesToRead >= BytesToRead
                     If Now > RamBufferTimeout Then
                         MessageBox.Show("File transfer failed. Please restart the instrument and try again.", "Warning", MessageBoxButtons.OK)
-                        SerialPort1.BaseStream.Flush()
+                        SerialPort1.DiscardInBuffer()
                         Exit Sub
                     End If
                 Loop
@@ -403,6 +406,7 @@ Partial Public Class frmMain
                     TempChar(k) = ChrW(TempRand.Next(97, 122))
                 Next
                 Dim tempvalue As Integer = FileName.IndexOf(".")
+                If tempvalue < 0 Then tempvalue = FileName.Length
                 FileName = FileName.Insert(tempvalue, "_")
                 FileName = FileName.Insert(tempvalue + 1, New String(TempChar))
                 FilePath = DirectoryPath & "\" & FileName & ".TRC"
@@ -429,8 +433,13 @@ Partial Public Class frmMain
 
             For j As Integer = 1 To NumFiles - 1
                 Array.Resize(TempOTDRFile, 8448)
+                Dim BlockTimeout As Date = Now.AddSeconds(3)
                 Do Until SerialPort1.BytesToRead >= 8448
-
+                    If Now > BlockTimeout Then
+                        MessageBox.Show("File transfer failed. Please restart the instrument and try again.", "Warning", MessageBoxButtons.OK)
+                        SerialPort1.DiscardInBuffer()
+                        Exit Sub
+                    End If
                 Loop
                 SerialPort1.Read(TempOTDRFile, 0, 8448)
 
@@ -458,6 +467,7 @@ Partial Public Class frmMain
                         TempChar(k) = ChrW(TempRand.Next(97, 122))
                     Next
                     Dim tempvalue As Integer = FileName.IndexOf(".")
+                    If tempvalue < 0 Then tempvalue = FileName.Length
                     FileName = FileName.Insert(tempvalue, "_")
                     FileName = FileName.Insert(tempvalue + 1, New String(TempChar))
                     FilePath = DirectoryPath & "\" & FileName & ".TRC"
@@ -560,6 +570,9 @@ Partial Public Class frmMain
 
             Threading.Thread.Sleep(1000)
 
+            Dim LTSFile As StreamWriter = Nothing
+            Try
+
             For LTSNum = 0 To 1999
                 LTSTemp(LTSNum) = New OldLTSFile
                 For MeasNum As Integer = 0 To 2
@@ -605,7 +618,7 @@ Partial Public Class frmMain
                 Next
             Next
 
-            Dim LTSFile As New StreamWriter(LTSDumpFileName)
+            LTSFile = New StreamWriter(LTSDumpFileName)
 
             Dim WavelengthString As String
             Dim UnitString As String
@@ -657,6 +670,15 @@ Partial Public Class frmMain
             Next
 
             LTSFile.Close()
+            Catch
+                If ConnectionManagerThread IsNot Nothing Then
+                    ConnectionManagerThread.Resume()
+                End If
+                If LTSFile IsNot Nothing Then
+                    LTSFile.Close()
+                End If
+                Throw
+            End Try
 
             If ConnectionManagerThread IsNot Nothing Then
                 ConnectionManagerThread.Resume()
@@ -748,13 +770,22 @@ Partial Public Class frmMain
                         SerialPort1.DiscardInBuffer()
                     End If
                 Catch ex As Exception
+                    Try
+                        SerialPort1.Close()
+                    Catch ex2 As Exception
 
+                    End Try
                     Exit Sub
                 End Try
             End If
         Loop Until (Attempts >= 5) Or SerialFailed = True
 
         If ResponseString <> "f" And SerialFailed = False Then
+            Try
+                SerialPort1.Close()
+            Catch ex As Exception
+
+            End Try
         End If
 
         Exit Sub
