@@ -107,6 +107,7 @@ Partial Public Class frmMain
         If ConnectionManagerThread IsNot Nothing Then
             ConnectionManagerThread.Suspend()
         End If
+        Try
 
         If SerialPort1.IsOpen = False Then
             If ConnectionManagerThread IsNot Nothing Then
@@ -202,6 +203,12 @@ Partial Public Class frmMain
             FileCollection(0) = "c:\code.bin"
             Clipboard.SetDataObject(New DataObject(DataFormats.FileDrop, FileCollection), True)
         End If
+        Catch
+            If ConnectionManagerThread IsNot Nothing Then
+                ConnectionManagerThread.Resume()
+            End If
+            Throw
+        End Try
 
         If ConnectionManagerThread IsNot Nothing Then
             ConnectionManagerThread.Resume()
@@ -494,9 +501,11 @@ Partial Public Class frmMain
                     ' about 0.1021 km.
                     ListOfPoints.Add(TempCounterA * kmPerPoint * (1.499 / LoadTrace.IOR), CDbl(emma) / 1000)
                 Catch ex As Exception
-                    ' An unparsable line repeats the previous point. TempCounterA still advances,
-                    ' so later points keep their correct distance.
-                    ListOfPoints.Add(ListOfPoints.Item(ListOfPoints.Count - 1).X, ListOfPoints.Item(ListOfPoints.Count - 1).Y)
+                    ' An unparsable line repeats the previous point, if there is one. TempCounterA
+                    ' still advances, so later points keep their correct distance.
+                    If ListOfPoints.Count > 0 Then
+                        ListOfPoints.Add(ListOfPoints.Item(ListOfPoints.Count - 1).X, ListOfPoints.Item(ListOfPoints.Count - 1).Y)
+                    End If
                 End Try
                 TempCounterA += 1
             End If
@@ -523,10 +532,11 @@ Partial Public Class frmMain
             Dim ix, iy As ListViewItem
             ix = x
             iy = y
-            ' An item with only one subitem compares as equal when it is x, and as greater when
-            ' only y has one subitem.
+            ' An item with only one subitem sorts before one with more, and two such items compare
+            ' as equal.
             If (ix.SubItems.Count = 1) Then
-                Return 0
+                If (iy.SubItems.Count = 1) Then Return 0
+                Return -1
             ElseIf (iy.SubItems.Count = 1) Then
                 Return 1
             End If
@@ -560,7 +570,8 @@ Partial Public Class frmMain
             iy = y
 
             If (ix.SubItems.Count = 1) Then
-                Return 0
+                If (iy.SubItems.Count = 1) Then Return 0
+                Return -1
             ElseIf (iy.SubItems.Count = 1) Then
                 Return 1
             End If
