@@ -16,7 +16,8 @@ Partial Public Class frmMain
 
             ' Compare the two items
             If listviewX.SubItems.Count = 1 Then
-                Return 0
+                If listviewY.SubItems.Count = 1 Then Return 0
+                Return -1
             ElseIf listviewY.SubItems.Count = 1 Then
                 Return 1
             End If
