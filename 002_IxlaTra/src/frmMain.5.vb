@@ -393,14 +393,15 @@ Partial Public Class frmMain
             OTDR.Graph.Cursors(0).Line.Line.Style = Drawing2D.DashStyle.Solid
             OTDR.Graph.Cursors(1).Line.Line.Style = Drawing2D.DashStyle.Dash
 
-            ' Any of these curves may be absent from the pane. The empty Catch lets that pass, but
-            ' it also skips the colour changes that follow in this block.
+            ' Any of these curves may be absent from the pane. An absent curve is skipped and the
+            ' others are still recoloured.
             Try
-                OTDR.Graph.GraphControl.GraphPane.CurveList("SpliceCurve1").Color = Color.DarkBlue
-                OTDR.Graph.GraphControl.GraphPane.CurveList("SpliceCurve2").Color = Color.DarkBlue
-
-                OTDR.Graph.GraphControl.GraphPane.CurveList("LSACurve1").Color = Color.DarkBlue
-                OTDR.Graph.GraphControl.GraphPane.CurveList("LSACurve2").Color = Color.DarkBlue
+                For Each CurveName As String In {"SpliceCurve1", "SpliceCurve2", "LSACurve1", "LSACurve2"}
+                    Dim FitCurve As CurveItem = OTDR.Graph.GraphControl.GraphPane.CurveList(CurveName)
+                    If FitCurve IsNot Nothing Then
+                        FitCurve.Color = Color.DarkBlue
+                    End If
+                Next
             Catch ex As Exception
             End Try
 
@@ -544,7 +545,9 @@ Partial Public Class frmMain
             End If
 
 
-            ListView_FileList_MouseDoubleClick_LoadTelcordiaTrace()
+            If Not ListView_FileList_MouseDoubleClick_LoadTelcordiaTrace() Then
+                Exit Sub
+            End If
             ' The row takes the colour of its curve, found by the file path used as the curve
             ' label.
             tmp.ForeColor = OTDR.Graph.GraphControl.GraphPane.CurveList(FilePath).Color
@@ -640,7 +643,7 @@ Partial Public Class frmMain
 
         'Update the trace's map and graph CurveItems.
         NewTrace.ZedGraph.CurveItem = OTDR.Graph.GraphControl.GraphPane.CurveList(NewTrace.FilePath)
-        NewTrace.Map.CurveItem = OTDR.Graph.GraphControl.GraphPane.CurveList(NewTrace.FilePath)
+        NewTrace.Map.CurveItem = OTDR.Map.GraphControl.GraphPane.CurveList(NewTrace.FilePath)
 
         ' Only the first trace becomes primary; loading a second leaves the primary unchanged.
         ' This call comes after the curves and cursors are on the graph.
@@ -689,7 +692,7 @@ Partial Public Class frmMain
             Return False
         End If
 
-        LoadTelcordiaTraceFromPath(SelectedItem.Name)
+        Return LoadTelcordiaTraceFromPath(SelectedItem.Name)
 
     End Function
 
