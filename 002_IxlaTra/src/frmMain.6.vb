@@ -383,12 +383,12 @@ Partial Public Class frmMain
                 ' trace keeps its previous image.
                 OTDR.Graph.PrimaryTrace.ScopeImage = OTDR.ScopeTab.ScopeImage.Image
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, My.Resources.str_Error, MessageBoxButtons.OK)
             End Try
         ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
             ' A right click clears the image from both the tab and the trace.
             OTDR.ScopeTab.ClearImage()
-            OTDR.Graph.PrimaryTrace.ScopeImage = Nothing
+            If OTDR.Graph.PrimaryTrace IsNot Nothing Then OTDR.Graph.PrimaryTrace.ScopeImage = Nothing
             Label_ScopeImage1Filename.Text = ""
         End If
     End Sub
@@ -407,11 +407,11 @@ Partial Public Class frmMain
                 OTDR.ScopeTab.SetImage2(OpenFileDialog1.FileName)
                 OTDR.Graph.PrimaryTrace.ScopeImage2 = OTDR.ScopeTab.ScopeImage2.Image
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, My.Resources.str_Error, MessageBoxButtons.OK)
             End Try
         ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
             OTDR.ScopeTab.ClearImage2()
-            OTDR.Graph.PrimaryTrace.ScopeImage2 = Nothing
+            If OTDR.Graph.PrimaryTrace IsNot Nothing Then OTDR.Graph.PrimaryTrace.ScopeImage2 = Nothing
             Label_ScopeImage1Filename.Text = ""
         End If
     End Sub
