@@ -124,37 +124,43 @@ Partial Public Class frmMain
 
     Public Sub UpdateConnectionToolTip(ByVal Text As String, ByVal x As Integer, ByVal y As Integer)
         Dim g As Graphics = Me.CreateGraphics
-        Dim tipSize As SizeF = g.MeasureString(Text, New Font("Ariel", 8, FontStyle.Regular))
+        Dim tipFont As New Font("Ariel", 8, FontStyle.Regular)
+        Dim tipSize As SizeF = g.MeasureString(Text, tipFont)
         Dim lines() As String = Text.Split(ControlChars.Cr)
         If lines.Length > 0 Then
             Dim max
             max = 0
             For i = 0 To lines.Length - 1
-                tipSize = g.MeasureString(lines(i), New Font("Ariel", 8, FontStyle.Regular))
+                tipSize = g.MeasureString(lines(i), tipFont)
                 If tipSize.Width > max Then
                     max = tipSize.Width
                 End If
             Next
             tipSize.Width = max
         End If
+        tipFont.Dispose()
+        g.Dispose()
         ToolTip_Connection.Show(Text, Me, New Point(TSB_ConnectionStatus.Bounds.X - tipSize.Width, y), 5000)
     End Sub
 
     Public Sub UpdateConnectionToolTip2(ByVal Text As String, ByVal x As Integer, ByVal y As Integer, ByVal time As Integer)
         Dim g As Graphics = Me.CreateGraphics
-        Dim tipSize As SizeF = g.MeasureString(Text, New Font("Ariel", 8, FontStyle.Regular))
+        Dim tipFont As New Font("Ariel", 8, FontStyle.Regular)
+        Dim tipSize As SizeF = g.MeasureString(Text, tipFont)
         Dim lines() As String = Text.Split(ControlChars.Cr)
         If lines.Length > 0 Then
             Dim max
             max = 0
             For i = 0 To lines.Length - 1
-                tipSize = g.MeasureString(lines(i), New Font("Ariel", 8, FontStyle.Regular))
+                tipSize = g.MeasureString(lines(i), tipFont)
                 If tipSize.Width > max Then
                     max = tipSize.Width
                 End If
             Next
             tipSize.Width = max
         End If
+        tipFont.Dispose()
+        g.Dispose()
         ' Hides any tip already showing so a new call replaces it. The display time comes from
         ' time, in milliseconds.
         If ToolTip_Connection.Active Then
@@ -284,7 +290,7 @@ Partial Public Class frmMain
                 TSB_DBOffset_Box.Text = newOffset
 
                 ' The primary trace curve is found by its label, which is the trace file path.
-                For i As Int16 = 0 To OTDR.Graph.GraphControl.GraphPane.CurveList(OTDR.Graph.PrimaryTrace.FilePath).Points.Count - 1
+                For i As Integer = 0 To OTDR.Graph.GraphControl.GraphPane.CurveList(OTDR.Graph.PrimaryTrace.FilePath).Points.Count - 1
                     OTDR.Graph.GraphControl.GraphPane.CurveList(OTDR.Graph.PrimaryTrace.FilePath).Points(i).Y += delta
                 Next
 
@@ -461,7 +467,9 @@ Partial Public Class frmMain
 
         ' Sends a single byte of value 100 to the instrument, then disconnects so the serial port
         ' is released before the simulator starts.
-        SerialPort1.Write(New Byte() {100}, 0, 1)
+        If SerialPort1.IsOpen Then
+            SerialPort1.Write(New Byte() {100}, 0, 1)
+        End If
         Disconnect(False)
 
         p = System.Diagnostics.Process.Start(path, arg)
