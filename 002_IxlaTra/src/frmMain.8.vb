@@ -29,15 +29,20 @@ Partial Public Class frmMain
         Dim med_scopeFont As New SolidBrush(Color.FromArgb(0, 0, 0))
 
         e.Graphics.DrawString("Connector Images", printVars.subtitleFont, med_scopeFont, x, y)
+        med_scopeFont.Dispose()
         y += 40
 
         x = e.MarginBounds.Left
-        Dim widthRatio As Single = img1.Width
-        Dim heightRatio As Single = img1.Height
+        Dim widthRatio As Single
+        Dim heightRatio As Single
         Dim renderWidth As Integer = 300
         Dim renderHeight As Integer = 228
-        e.Graphics.DrawImage(img1, x, y, renderWidth, renderHeight)
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(x, y, renderWidth, renderHeight))
+        If img1 IsNot Nothing Then
+            widthRatio = img1.Width
+            heightRatio = img1.Height
+            e.Graphics.DrawImage(img1, x, y, renderWidth, renderHeight)
+            e.Graphics.DrawRectangle(Pens.Black, New Rectangle(x, y, renderWidth, renderHeight))
+        End If
 
         ' The second image is right-aligned, so the pair spans the margin width with a gap between
         ' them.
@@ -104,7 +109,7 @@ Partial Public Class frmMain
         ' trendPrintFooterS image is drawn in its place at its own size.
         If IO.File.Exists(My.Computer.FileSystem.SpecialDirectories.MyDocuments + "\PriteNor v2\Logo\logo") Then
             Try
-                Dim logo As New Bitmap(My.Computer.FileSystem.SpecialDirectories.MyDocuments + "\PriteNor v2\Logo\logo")
+                Using logo As New Bitmap(My.Computer.FileSystem.SpecialDirectories.MyDocuments + "\PriteNor v2\Logo\logo")
                 Dim logoWidth As Object = logo.Width
                 Dim logoHeight As Object = logo.Height
                 ' Keeps the logo's aspect ratio at a fixed height of 30. For example, a 200x50
@@ -113,6 +118,7 @@ Partial Public Class frmMain
                 logoHeight = 30
                 logoWidth = Convert.ToInt32(30 * scaleFactor)
                 e.Graphics.DrawImage(logo, e.MarginBounds.Left, e.MarginBounds.Top, logoWidth, logoHeight)
+                End Using
 
             Catch ex As Exception
                 e.Graphics.DrawImage(My.Resources.trendPrintFooterS, e.MarginBounds.Left, e.MarginBounds.Top, My.Resources.trendPrintFooterS.Size.Width, My.Resources.trendPrintFooterS.Size.Height)
@@ -132,6 +138,7 @@ Partial Public Class frmMain
         y += 45
         Dim time_fontBrush As New SolidBrush(Color.FromArgb(20, 60, 144))
         e.Graphics.DrawString(str_OTDR_Certification_Report, printVars.subtitleFont, time_fontBrush, x, y)
+        time_fontBrush.Dispose()
         y += 40
 
 
@@ -144,74 +151,79 @@ Partial Public Class frmMain
         sf.LineAlignment = StringAlignment.Center
         ' Text that does not fit its cell is cut at a word boundary and ends with an ellipsis.
         sf.Trimming = StringTrimming.EllipsisWord
+        Dim boldFont As New Font(printVars.printFont, FontStyle.Bold)
+        Dim regularFont As New Font(printVars.printFont, FontStyle.Regular)
 
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, y, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight))
         ' Only the file name is printed, not its folder path.
-        e.Graphics.DrawString(str_File & ": " & IO.Path.GetFileName(printVars.trace.FilePath), New Font(printVars.printFont, FontStyle.Bold), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, (e.MarginBounds.Right - e.MarginBounds.Left), printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(str_File & ": " & IO.Path.GetFileName(printVars.trace.FilePath), boldFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, (e.MarginBounds.Right - e.MarginBounds.Left), printVars.cellHeight - 6), sf)
         y += printVars.cellHeight
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, y, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight))
         ' y is not advanced after this cell. The customer cell below is drawn over the right half
         ' of the same row, which splits it into two cells.
-        e.Graphics.DrawString(labels(0), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, (e.MarginBounds.Right - e.MarginBounds.Left), printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(0), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, (e.MarginBounds.Right - e.MarginBounds.Left), printVars.cellHeight - 6), sf)
 
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + cellWidth, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(1), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, (e.MarginBounds.Right - e.MarginBounds.Left), printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(1), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, (e.MarginBounds.Right - e.MarginBounds.Left), printVars.cellHeight - 6), sf)
         y += printVars.cellHeight
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(2), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(2), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + cellWidth, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(3), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(3), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
         y += printVars.cellHeight
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(4), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(4), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + cellWidth, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(5), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(5), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
         y += printVars.cellHeight
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(6), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(6), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + cellWidth, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(7), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(7), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
         y += printVars.cellHeight
 
         ' This row is split quarter, quarter, half: version, calibration date, then the test
         ' standard in the right half.
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, y, small_cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(SWVersion, New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, small_cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(SWVersion, regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, small_cellWidth, printVars.cellHeight - 6), sf)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + small_cellWidth, y, small_cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(calDate, New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + small_cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(calDate, regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + small_cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + cellWidth, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(testStandard, New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(testStandard, regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
         y += printVars.cellHeight
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(8), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(8), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + cellWidth, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(9), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(9), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
         y += printVars.cellHeight
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(10), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(10), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left + cellWidth, y, cellWidth, printVars.cellHeight))
-        e.Graphics.DrawString(labels(11), New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
+        e.Graphics.DrawString(labels(11), regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left + cellWidth + 2, y + 3, cellWidth, printVars.cellHeight - 6), sf)
         y += printVars.cellHeight
 
         e.Graphics.DrawRectangle(Pens.Black, New Rectangle(e.MarginBounds.Left, y, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight * 3))
         ' No StringFormat is passed here, so the notes wrap within the three-row box without
         ' ellipsis trimming.
-        e.Graphics.DrawString(OTDR.Graph.PrimaryTrace.Header.Notes, New Font(printVars.printFont, FontStyle.Regular), Brushes.Black, New RectangleF(e.MarginBounds.Left, y + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight * 3))
+        e.Graphics.DrawString(OTDR.Graph.PrimaryTrace.Header.Notes, regularFont, Brushes.Black, New RectangleF(e.MarginBounds.Left, y + 3, e.MarginBounds.Right - e.MarginBounds.Left, printVars.cellHeight * 3))
+        boldFont.Dispose()
+        regularFont.Dispose()
+        sf.Dispose()
         ' Moves 5 less than the box height, then adds a 30 gap before the next section.
         y += printVars.cellHeight * 3 - 5
 
