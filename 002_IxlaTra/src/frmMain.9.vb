@@ -77,6 +77,8 @@ Partial Public Class frmMain
         If printVars.file.testStandard <> 255 Then
             e.Graphics.DrawString(str4, regularFont, Brushes.Black, New RectangleF(c4 + 2, rowTop + 3, cellWidth, cellHeight - 5), sf)
         End If
+        regularFont.Dispose()
+        boldFont.Dispose()
     End Sub
 
     ''' <summary>
@@ -88,6 +90,7 @@ Partial Public Class frmMain
         printVars.cursor.X = e.MarginBounds.Left
         Dim holder As New SolidBrush(Color.FromArgb(20, 60, 144))
         e.Graphics.DrawString(My.Resources.Resources.str_Power_Meter_Measurements, printVars.subtitleFont, holder, printVars.cursor.X, printVars.cursor.Y)
+        holder.Dispose()
         printVars.cursor.Y += 30
 
         e.Graphics.DrawLine(Pens.Black, e.MarginBounds.Left, printVars.cursor.Y, e.MarginBounds.Right, printVars.cursor.Y)
@@ -174,6 +177,8 @@ Partial Public Class frmMain
         LTS_PrintMeasurements_Trend_PrintTableRow(1490, row4, col1, col2, col3, col4, colWidth, rowHeight, sf, e, printVars)
         LTS_PrintMeasurements_Trend_PrintTableRow(1550, row5, col1, col2, col3, col4, colWidth, rowHeight, sf, e, printVars)
         LTS_PrintMeasurements_Trend_PrintTableRow(1625, row6, col1, col2, col3, col4, colWidth, rowHeight, sf, e, printVars)
+        boldFont.Dispose()
+        sf.Dispose()
 
     End Sub
 
@@ -191,6 +196,7 @@ Partial Public Class frmMain
         printVars.cursor.X = e.MarginBounds.Left
         Dim holder As New SolidBrush(Color.FromArgb(20, 60, 144))
         e.Graphics.DrawString("Connector Images", printVars.subtitleFont, holder, printVars.cursor.X, printVars.cursor.Y)
+        holder.Dispose()
         printVars.cursor.Y += 30
 
         e.Graphics.DrawLine(Pens.Black, e.MarginBounds.Left, printVars.cursor.Y, e.MarginBounds.Right, printVars.cursor.Y)
