@@ -109,14 +109,14 @@ Partial Public Class frmMain
     ''' instance. It suspends whichever thread calls it. On the UI thread the form stops painting
     ''' and handling input for the whole delay.
     ''' </summary>
-    Public Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Long)
+    Public Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Integer)
     ''' <summary>
     ''' Synthesizes a keystroke into the system input stream, which reaches whatever window has
     ''' focus, not this form in particular. A full key press takes two calls: dwFlags 0 for key
     ''' down, then 2 (KEYEVENTF_KEYUP) for key up. Leaving out the second call leaves the key
     ''' logically held down.
     ''' </summary>
-    Private Declare Sub keybd_event Lib "user32" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Long, ByVal dwExtraInfo As Long)
+    Private Declare Sub keybd_event Lib "user32" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Integer, ByVal dwExtraInfo As IntPtr)
 
     ''' <summary>
     ''' Same rules as ConnectionManagerThread: it is a foreground thread unless IsBackground is set,
