@@ -29,8 +29,8 @@ Public Class frmOSAVI
         Select Case m.Msg
             Case WM_NCHITTEST
                 Dim p As Point
-                p.X = m.LParam.ToInt32 And 65535
-                p.Y = m.LParam.ToInt32 >> 16
+                p.X = CInt((m.LParam.ToInt64() And &HFFFFL) Xor &H8000L) - &H8000
+                p.Y = CInt(((m.LParam.ToInt64() >> 16) And &HFFFFL) Xor &H8000L) - &H8000
                 p = PointToClient(p)
                 MyBase.WndProc(m)
                 If Not ((p.X > 234 And p.X < 304 And p.Y > 318 And p.Y < 353) Or (p.X > 84 And p.X < 154 And p.Y > 300 And p.Y < 353) Or (p.X > 22 And p.X < 92 And p.Y > 395 And p.Y < 430) Or (p.X > 22 And p.X < 92 And p.Y > 473 And p.Y < 508) Or (p.X > 234 And p.X < 304 And p.Y > 550 And p.Y < 585) Or (p.X > 84 And p.X < 154 And p.Y > 550 And p.Y < 585) Or (p.X > 160 And p.X < 225 And p.Y > 420 And p.Y < 475) Or (p.X > 160 And p.X < 225 And p.Y > 370 And p.Y < 420) Or (p.X > 160 And p.X < 225 And p.Y > 475 And p.Y < 535) Or (p.X > 110 And p.X < 160 And p.Y > 420 And p.Y < 475) Or (p.X > 225 And p.X < 275 And p.Y > 420 And p.Y < 475)) Then
@@ -84,6 +84,7 @@ Public Class frmOSAVI
             End If
             If frmMain.SerialPort1.BytesToRead > 100000 Then
                 frmMain.SerialPort1.ReadExisting()
+                If frmMain.SerialPort1.BytesToRead = 0 Then Exit Sub
             End If
 
         Catch ex As Exception
@@ -94,8 +95,9 @@ Public Class frmOSAVI
         Dim CurrentChar As Integer = frmMain.SerialPort1.ReadByte()
 
         If CurrentChar = &H46 Then
-            While frmMain.SerialPort1.BytesToRead = 0
-            End While
+            If Not WaitForBytesWithTimeout(1, 1000) Then
+                Exit Sub
+            End If
             CurrentChar = frmMain.SerialPort1.ReadByte()
             If CurrentChar = &H52 Then
                 UsingErrorCheck = False
@@ -249,7 +251,10 @@ Public Class frmOSAVI
         Else
             Label1.Text = Math.Floor(Elapsed.TotalMilliseconds).ToString + "ms @ " + Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString + "kb/s"
         End If
-        frmMain.SerialPort1.Read(DataBuffer, 0, Size)
+        Dim NumBytes As Integer = 0
+        Do While NumBytes < Size
+            NumBytes += frmMain.SerialPort1.Read(DataBuffer, NumBytes, Size - NumBytes)
+        Loop
         If UsingErrorCheck Then
             For i = 0 To Size - 1
                 Count += DataBuffer(i)
@@ -276,15 +281,18 @@ Public Class frmOSAVI
                 BitmapStream.Seek(LineValue - 2, IO.SeekOrigin.Begin)
                 BitmapStream.WriteByte(Palette(ColorIndex).ToArgb And &HFF)
                 LineValue -= 3
-                If LineValue < 0 And Ena Then
+                If LineValue < 54 Then
 
-                    Exit For
+                    Exit Do
 
                 End If
             Next
         Loop
+        BitmapStream.Seek(0, IO.SeekOrigin.Begin)
+        Dim OldImage As System.Drawing.Image = VirtualScreen.Image
         VirtualScreen.Image = Image.FromStream(BitmapStream)
         VirtualScreen.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        If OldImage IsNot Nothing AndAlso OldImage IsNot image Then OldImage.Dispose()
     End Sub
     Private Sub ScreenClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles VirtualScreen.MouseClick, PictureBox1.MouseClick
         Dim CurrentPos As Point
