@@ -41,8 +41,8 @@ Public Class frmOTDRVI
                 Dim pos As New Point
                 ' LParam carries screen coordinates, X in the low 16 bits and Y in the high 16
                 ' bits.
-                pos.X = m.LParam.ToInt32 And &HFFFF
-                pos.Y = m.LParam.ToInt32 >> 16
+                pos.X = BitConverter.ToInt16(BitConverter.GetBytes(m.LParam.ToInt64()), 0)
+                pos.Y = BitConverter.ToInt16(BitConverter.GetBytes(m.LParam.ToInt64()), 2)
                 pos = Me.PointToClient(pos)
 
                 ' Default handling runs first so m.Result holds the default hit code that the
@@ -130,6 +130,7 @@ Public Class frmOTDRVI
             ' A backlog over 100000 bytes is dropped rather than decoded.
             If frmMain.SerialPort1.BytesToRead > 100000 Then
                 frmMain.SerialPort1.ReadExisting()
+                If frmMain.SerialPort1.BytesToRead = 0 Then Exit Sub
             End If
         Catch ex As Exception
             ' BytesToRead throws once the port is gone, so this is treated as a lost link.
@@ -326,7 +327,10 @@ Public Class frmOTDRVI
         Dim numbersTimeSpan As TimeSpan = Now.Subtract(MasterTimer)
 
         Label1.Text = Math.Floor(numbersTimeSpan.TotalMilliseconds).ToString & "ms @ " & Math.Floor(frmMain.SerialPort1.BaudRate / 1000) & "kb/s"
-        frmMain.SerialPort1.Read(Buffer, 0, DataSize)
+        Dim NumBytes As Integer = 0
+        Do While NumBytes < DataSize
+            NumBytes += frmMain.SerialPort1.Read(Buffer, NumBytes, DataSize - NumBytes)
+        Loop
         If UsingErrorCheck = True Then
             'Compute Checksum
             For i As Integer = 0 To DataSize - 1
@@ -377,8 +381,8 @@ Public Class frmOTDRVI
                     BitmapStream.WriteByte((Palette2(CheckSum).ToArgb()) And 255)
                 End If
                 index -= 3
-                If index < 0 Then
-                    Exit For ' Picture is saturated
+                If index < 54 Then
+                    Exit Do ' Picture is saturated
                 End If
             Next
         Loop
@@ -387,8 +391,11 @@ Public Class frmOTDRVI
         ' first pixel received lands top-right. Flipping on X puts it top-left. GDI+ needs the
         ' source stream for as long as the image lives, so BitmapStream stays a field and is not
         ' disposed.
+        Dim OldImage As System.Drawing.Image = PictureBox1.Image
+        BitmapStream.Seek(0, System.IO.SeekOrigin.Begin)
         PictureBox1.Image = Image.FromStream(BitmapStream)
         PictureBox1.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        If OldImage IsNot Nothing AndAlso OldImage IsNot image Then OldImage.Dispose()
     End Sub
 
 
@@ -986,15 +993,14 @@ Public Class frmOTDRVI
         Else
             Speed += 1
         End If
+        If Speed > 255 Then Exit Sub
 
         ' Order matters. 59 announces the change, and the divisor is sent and acknowledged at the
         ' old rate; only then does the host switch. A 75 then requests a test frame at the new
         ' rate, and a second 75 confirms it.
         Call SendByte(59) 'ESC Z
         If WaitForBytesWithTimeout(1, 1000) = False Then
-            ' On any failure the host rate is set from a divisor 5 above the one attempted.
-            Speed += 5
-            frmMain.SerialPort1.BaudRate = 100000000 / ((Speed + 1) * 8)
+            ' Without an acknowledgement the instrument kept its divisor, so the host keeps its rate.
             Exit Sub
         End If
         frmMain.SerialPort1.ReadExisting()
@@ -1055,8 +1061,6 @@ Public Class frmOTDRVI
 
         Call SendByte(59) 'ESC Z
         If WaitForBytesWithTimeout(1, 1000) = False Then
-            Speed += 5
-            frmMain.SerialPort1.BaudRate = 100000000 / ((Speed + 1) * 8)
             Exit Sub
         End If
         frmMain.SerialPort1.ReadExisting()
@@ -1074,7 +1078,7 @@ Public Class frmOTDRVI
         frmMain.SerialPort1.BaseStream.Flush()
         frmMain.SerialPort1.ReadExisting()
         ' Here the rate label changes before the test frame; a failed test then resets the rate
-        ' without updating the label.
+        ' and updates the label again.
         AutoMax.Text = Math.Floor(frmMain.SerialPort1.BaudRate / 1000) & "kb/s"
         ToolStrip1.Refresh()
 
@@ -1084,6 +1088,8 @@ Public Class frmOTDRVI
         Else
             Speed += 5
             frmMain.SerialPort1.BaudRate = 100000000 / ((Speed + 1) * 8)
+            AutoMax.Text = Math.Floor(frmMain.SerialPort1.BaudRate / 1000) & "kb/s"
+            ToolStrip1.Refresh()
         End If
 
     End Sub
