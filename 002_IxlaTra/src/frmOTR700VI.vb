@@ -66,8 +66,8 @@ Public Class frmOTR700VI
                 ' LParam carries the screen position, with X in the low 16 bits and Y in the high
                 ' 16 bits. It is converted to form client coordinates to match the rectangles
                 ' below.
-                LPos.X = m.LParam.ToInt32 And &HFFFF
-                LPos.Y = m.LParam.ToInt32 >> 16
+                LPos.X = CInt((m.LParam.ToInt64() And &HFFFFL) Xor &H8000L) - &H8000
+                LPos.Y = CInt(((m.LParam.ToInt64() >> 16) And &HFFFFL) Xor &H8000L) - &H8000
                 LPos = Me.PointToClient(LPos)
                 MyBase.WndProc(m)
                 ' exclude the button areas from dragging
@@ -122,9 +122,9 @@ Public Class frmOTR700VI
 
         'Retrieve Model Numbers
         SendByte(&HCB)
-        ' Waits for 3 bytes but reads 4. The first byte is overwritten, so Model keeps the second.
+        ' Waits for the 4 bytes it reads. The first byte is overwritten, so Model keeps the second.
         ' Version is the next two, high byte first, so 0x01, 0x2C gives 300.
-        If WaitForBytesWithTimeout(3, 1000) Then
+        If WaitForBytesWithTimeout(4, 1000) Then
             'OK
             Model = frmMain.SerialPort1.ReadByte
             Model = frmMain.SerialPort1.ReadByte
@@ -191,6 +191,7 @@ Public Class frmOTR700VI
                 'Seems like the buffer is getting full when the frame data is streaming in
                 If frmMain.SerialPort1.BytesToRead > 100000 Then
                     frmMain.SerialPort1.ReadExisting()
+                    If frmMain.SerialPort1.BytesToRead = 0 Then Exit Sub
                 End If
             End If
 
@@ -500,8 +501,13 @@ Public Class frmOTR700VI
         Label1.Text = Math.Floor(TimeSpan.TotalMilliseconds).ToString & "ms @ " & Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
 
 
-        frmMain.SerialPort1.Read(ReceiveBuffer, 0, CompressedSize - 768)
-        frmMain.SerialPort1.Read(PalatteBuffer, 0, 768)
+        Do While NumBytes < CompressedSize - 768
+            NumBytes = NumBytes + frmMain.SerialPort1.Read(ReceiveBuffer, NumBytes, CompressedSize - 768 - NumBytes)
+        Loop
+        NumBytes = 0
+        Do While NumBytes < 768
+            NumBytes = NumBytes + frmMain.SerialPort1.Read(PalatteBuffer, NumBytes, 768 - NumBytes)
+        Loop
 
         ' The checksum covers the image bytes only, not the palette. It is their sum modulo 65536,
         ' so bytes 0x10, 0xFF, 0x02 give 0x111 = 273.
@@ -567,16 +573,19 @@ Public Class frmOTR700VI
                 Index = Index - 3
 
                 'Avoid buffer overflow from bad transmission or loss of sync
-                If Index < 0 Then
-                    Exit For
+                If Index < &H36 Then
+                    Exit Do
                 End If
             Next
         Loop
 
         ' The rows were filled right to left, so the horizontal flip puts the first decoded pixel
         ' back at the top-left corner.
+        Dim OldImage As System.Drawing.Image = PictureBox1.Image
+        BitmapStream.Seek(0, IO.SeekOrigin.Begin)
         PictureBox1.Image = Image.FromStream(BitmapStream)
         PictureBox1.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        If OldImage IsNot Nothing AndAlso OldImage IsNot image Then OldImage.Dispose()
 
     End Sub
 
@@ -662,7 +671,9 @@ Public Class frmOTR700VI
         Label1.Text = Math.Floor(TimeSpan.TotalMilliseconds).ToString & "ms @ " & Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
 
 
-        frmMain.SerialPort1.Read(ReceiveBuffer, 0, CompressedSize)
+        Do While NumBytes < CompressedSize
+            NumBytes = NumBytes + frmMain.SerialPort1.Read(ReceiveBuffer, NumBytes, CompressedSize - NumBytes)
+        Loop
 
         ' Same rule as ReadFrameAndPalette: the sum of all CompressedSize bytes modulo 65536 must
         ' equal the 16-bit value from the header.
@@ -748,14 +759,17 @@ Public Class frmOTR700VI
                 Index = Index - 3
 
                 'Avoid buffer overflow from bad transmission or loss of sync
-                If Index < 0 Then
-                    Exit For
+                If Index < &H36 Then
+                    Exit Do
                 End If
             Next
         Loop
 
+        Dim OldImage As System.Drawing.Image = PictureBox1.Image
+        BitmapStream.Seek(0, IO.SeekOrigin.Begin)
         PictureBox1.Image = Image.FromStream(BitmapStream)
         PictureBox1.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        If OldImage IsNot Nothing AndAlso OldImage IsNot image Then OldImage.Dispose()
 
     End Sub
 
