@@ -67,8 +67,8 @@ Public Class frmOVPVI
             Case WM_NCHITTEST
                 ' LParam carries screen coordinates, with X in the low 16 bits and Y in the high
                 ' 16.
-                position.X = m.LParam.ToInt32() And &HFFFF
-                position.Y = m.LParam.ToInt32() >> 16
+                position.X = CInt((m.LParam.ToInt64() And &HFFFFL) Xor &H8000L) - &H8000
+                position.Y = CInt(((m.LParam.ToInt64() >> 16) And &HFFFFL) Xor &H8000L) - &H8000
                 position = PointToClient(position)
                 ' Default handling runs first, and only an HTCLIENT result is replaced. Any other
                 ' result, such as a border in compact mode, is kept.
@@ -153,7 +153,7 @@ Public Class frmOVPVI
 
         SendByte(&HCB) 'GET MODEL AND VERSION
 
-        If WaitForBytesWithTimeout(3, 1000) = False Then
+        If WaitForBytesWithTimeout(4, 1000) = False Then
             Me.Close()
             Exit Sub
         End If
@@ -206,6 +206,7 @@ Public Class frmOVPVI
             ' A backlog over 100,000 bytes is discarded unparsed.
             If frmMain.SerialPort1.BytesToRead > 100000 Then
                 frmMain.SerialPort1.ReadExisting()
+                If frmMain.SerialPort1.BytesToRead = 0 Then Exit Sub
             End If
 
         Catch ex As Exception
@@ -453,7 +454,10 @@ Public Class frmOVPVI
         Elapsed = Now.Subtract(MasterTimer)
         Label1.Text = Math.Floor(Elapsed.TotalMilliseconds).ToString & "ms @ " & Math.Floor(frmMain.SerialPort1.BaudRate / 1000).ToString & "kb/s"
 
-        frmMain.SerialPort1.Read(data, 0, Length)
+        Dim NumBytes As Integer = 0
+        Do While NumBytes < Length
+            NumBytes += frmMain.SerialPort1.Read(data, NumBytes, Length - NumBytes)
+        Loop
 
         If UsingErrorCheck Then
 
@@ -537,7 +541,7 @@ Public Class frmOVPVI
 
                 Counter -= 3
 
-                If Counter < 0 Then Exit For
+                If Counter < 54 Then Exit While
 
             Next
 
@@ -546,8 +550,11 @@ Public Class frmOVPVI
         ' With a positive height the BMP is bottom-up, so the last bytes hold the top row's
         ' rightmost pixel. Filling backwards lays each row right to left, and FlipX mirrors it
         ' back. The payload therefore runs from the top-left pixel.
+        Dim OldImage As System.Drawing.Image = PictureBox1.Image
+        BitmapStream.Seek(0, IO.SeekOrigin.Begin)
         PictureBox1.Image = Image.FromStream(BitmapStream)
         PictureBox1.Image.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        If OldImage IsNot Nothing AndAlso OldImage IsNot image Then OldImage.Dispose()
 
     End Sub
 
@@ -565,6 +572,8 @@ Public Class frmOVPVI
         Dim ErrorCount As Integer = 0
 
         Dim Stream As FileStream = New FileStream("C:\test.001", System.IO.FileMode.Create)
+
+        Try
 
         'READ DATA LENGTH
         Length = frmMain.SerialPort1.ReadByte()
@@ -601,7 +610,10 @@ Public Class frmOVPVI
 
         End While
 
-        frmMain.SerialPort1.Read(data, 0, Length)
+        Dim NumBytes As Integer = 0
+        Do While NumBytes < Length
+            NumBytes += frmMain.SerialPort1.Read(data, NumBytes, Length - NumBytes)
+        Loop
 
         'CHECK ERROR INTEGRITY
 
@@ -624,6 +636,10 @@ Public Class frmOVPVI
 
         Stream.Close()
 
+        Finally
+            Stream.Close()
+        End Try
+
     End Sub
 
     ''' <summary>
@@ -635,8 +651,8 @@ Public Class frmOVPVI
 
         If e.Button = Windows.Forms.MouseButtons.Left Then
 
-            If p.X < 0 Or p.X > 320 Then Exit Sub
-            If p.Y < 0 Or p.Y > 240 Then Exit Sub
+            If p.X < 0 Or p.X > 240 Then Exit Sub
+            If p.Y < 0 Or p.Y > 320 Then Exit Sub
 
             ' Everything pending, including part of a frame, is dropped so the next byte read is
             ' the reply to 18.
