@@ -138,7 +138,7 @@ Partial Public Class frmMain
         ' Draw cell text
         e.Graphics.DrawString(item.Text, printVars.printFont, Brushes.Black, e.MarginBounds.Left + 4, printVars.cursor.Y + 2)
 
-        If item.SubItems(1).Text = "Fail" Then
+        If item.SubItems(1).Text = My.Resources.str_Fail Then
             isFail = True
             e.Graphics.DrawString(item.SubItems(1).Text, printVars.printFont, Brushes.Red, e.MarginBounds.Left + column_width * 1 + 4, printVars.cursor.Y + 2)
         Else
