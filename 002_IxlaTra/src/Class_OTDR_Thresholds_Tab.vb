@@ -119,7 +119,7 @@ Public Class Class_OTDR_Thresholds_Tab
     ''' </summary>
     Sub UpdateCell(ByRef cell As My_Table_Cell_Class, t As String)
         cell.text = t
-        frmMain.Tab_Measurements.Invalidate(cell.rect_Print)
+        frmMain.Tab_Thresholds.Invalidate(cell.rect_Print)
         AutoSize()
     End Sub
 
