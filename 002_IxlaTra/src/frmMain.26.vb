@@ -253,6 +253,7 @@ Partial Public Class frmMain
         e.Graphics.DrawString("Serial: " & OSAFileData.HeaderData.Serial, _Font_Ariel_8, Brushes.Black, New RectangleF(x + 168, y + 30, 166, 15))
         e.Graphics.DrawString("Cable ID: " & OSAFileData.HeaderData.CableID, _Font_Ariel_8, Brushes.Black, New RectangleF(x + 168, y + 45, 166, 15))
         e.Graphics.DrawString("Notes: " & OSAFileData.HeaderData.Notes, _Font_Ariel_8, Brushes.Black, New RectangleF(x + 334, y + 0, 167, 60))
+        _Font_Ariel_8.Dispose()
     End Sub
 
 End Class
