@@ -3,8 +3,9 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' The header editor, the threshold editor and the Edit menu, run through frmMain's default
-''' instance as the program reaches them, on .sor files made from the BriveDex sample upload. Limits
-''' and standards are kept only in a file's TREND block, so the traces here are given one.
+''' instance as the program reaches them, on .sor files made from the BriveDex sample upload. Test
+''' standards and trend limits are kept only in a file's TREND block, so most traces here are given
+''' one.
 ''' </summary>
 Public Class EditorTests
 
@@ -101,6 +102,23 @@ Public Class EditorTests
         Assert.Equal({"Fail", "Fail"}, passColumn())
         Assert.Equal(0.05, Reopen(b).TrendData.SpliceLossMax, 3)
         Assert.True(Reopen(b).TrendData.SpliceLossEnabled)
+    End Sub
+
+    ''' <summary>
+    ''' A file with no TREND block keeps custom limits in its own thresholds, which Save writes.
+    ''' </summary>
+    <Fact>
+    Public Sub ThresholdEditorSaveWritesCustomLimitsIntoAFileWithoutTrend()
+        Dim path = Sample(BriveDexUploads.NewFolder(), "a.sor", False)
+        OpenPrimary(path)
+        Dim editor As New Form_Threshold_Editor
+        editor.Show()
+        editor.Controls.Find("TextBox_SpliceLoss", True).Single().Text = "0.05"
+        ' The sample's system ORL limit is 0.00, below the 14.5 the editor accepts.
+        CType(editor.Controls.Find("CheckBox_SystemORL", True).Single(), CheckBox).Checked = False
+        CType(editor.Controls.Find("Button_Save", True).Single(), Button).PerformClick()
+
+        Assert.Equal(0.05, Reopen(path).Thresholds.SpliceLoss.Value, 3)
     End Sub
 
     <Fact>

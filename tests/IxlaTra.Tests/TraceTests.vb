@@ -76,6 +76,7 @@ Public Class TraceTests
         g.ActiveCursorIndex = 7000
         g.OTDR_Graph_KeyDown(New KeyEventArgs(Keys.Enter))
         Assert.Equal(30.0, g.Cursors(1).Index)
+
     End Sub
 
     <Fact>
@@ -88,6 +89,10 @@ Public Class TraceTests
         g.Handles_Cursor_Moved()
         ' Zone averages 29.8016 and 29.4968, less 64 points x 0.508 m x SpliceSlopeAdjust.
         Assert.Equal(0.295, g.Cursors(0).Loss, 3)
+        ' At point 10 the zone 64 points before the cursor starts before the trace.
+        Dim err = ""
+        Main.CalculateSpliceLoss(10, err)
+        Assert.Equal("N/A", err)
         IxlaTra.My.MySettings.Default.LossMode = "LSA"
         Assert.Equal(0.282, Main.GetLSALossAt(2000), 3)
 
@@ -119,9 +124,15 @@ Public Class TraceTests
         Assert.True(Main.TSB_Unit_Kf.Checked)
         Assert.Equal("Cursor A = 0.295 dB at 3.2784 Kf", Main.Label_CursorA.Text)
 
+        ' The curve is made longer than 32767 points, and the offset reaches its last point too.
+        Dim curve = CType(g.PrimaryTraceCurve.Points, ZedGraph.PointPairList)
+        For i = curve.Count To 39999
+            curve.Add(curve(i - 1).X + curve(1).X, 2.0)
+        Next
         Main.TSB_DBOffset_Box.Text = "5"
         Main.OTDR_ToolBarClick_DBOffset(Nothing, New KeyEventArgs(Keys.Enter))
         Assert.Equal(35.0, g.PrimaryTraceCurve.Points(0).Y, 3)
+        Assert.Equal(7.0, g.PrimaryTraceCurve.Points(39999).Y, 3)
         onDisk = New OTDR_Trace_Class(p(0))
         onDisk.Load()
         Assert.Equal(30.0, onDisk.ZedGraph.PointList(0).Y, 3)
