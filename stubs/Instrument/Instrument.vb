@@ -1,6 +1,6 @@
 ' Stand-in for the instrument (an OTDR on the serial link). It is a console program that runs on the
-' far end of a pseudo-terminal pair and answers as frmMain.17.vb (ConnectionManager, FindCommands),
-' the Download* handlers and frmDebug expect an instrument to:
+' far end of a pseudo-terminal pair and answers as frmMain.ConnectionManager.vb (ConnectionManager,
+' FindCommands), the Download* handlers and frmDebug expect an instrument to:
 '
 '   socat pty,raw,echo=0,link=/dev/ttyUSB9 pty,raw,echo=0,link=/tmp/instrument &
 '   mono Instrument.exe -brr 107 -model 12 -version 4660 [-flash flash.bin] [-port /tmp/instrument] file.sor file.lts ...
