@@ -62,8 +62,9 @@ Public Class Form_Threshold_Editor
     Private Sub Init(Thresholds As OTDR_Trace_Class.OTDR_Trace_Thresholds, Standard As frmMain.TestStandardClass)
 
         ' This is set before Clear because Clear unchecks boxes and empties texts, and each of
-        ' those raises a handler. Init also runs from ComboBox_Presets_SelectedValueChanged, which
-        ' takes only the user's own choice, so selecting Standard.Name below does not re-enter Init.
+        ' those raises a handler. Init also runs from ComboBox_Presets_SelectionChangeCommitted,
+        ' which takes only the user's own choice, so selecting Standard.Name below does not
+        ' re-enter Init.
         programmaticInput = True
 
         Clear()
@@ -732,7 +733,7 @@ Public Class Form_Threshold_Editor
         Return Nothing
     End Function
 
-    Private Sub ComboBox_Presets_SelectedValueChanged(sender As Object, e As EventArgs) Handles ComboBox_Presets.SelectionChangeCommitted
+    Private Sub ComboBox_Presets_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles ComboBox_Presets.SelectionChangeCommitted
         If programmaticInput Then Exit Sub
         ' When Custom is chosen, Init receives Nothing, because Custom is not in the name table.
         ' Init then repopulates the fields from the trace file.
