@@ -371,6 +371,9 @@ Partial Public Class frmMain
                 MenuBar_Update()
                 TSB_Connect.ToolTipText = My.Resources.str_Start_VI__Instrument_not_connected
             End Try
+        ElseIf SearchCommands = False Then
+            ' The downloads wait in a loop on this call, so a port lost on the way ends the download.
+            Throw New IOException(My.Resources.str_Disconnected)
         End If
     End Sub
 

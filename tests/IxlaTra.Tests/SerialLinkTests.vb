@@ -75,6 +75,35 @@ Public Class SerialLinkTests
     End Sub
 
     ''' <summary>
+    ''' A frame cut short as the instrument goes away: the port's far end (socat's pseudo-terminal)
+    ''' is gone, GetNewBytes drops the port, and the download waiting for the rest ends with an
+    ''' IOException, which GetNewBytes(True) takes as a disconnect, instead of waiting for ever.
+    ''' </summary>
+    <Fact>
+    Public Sub DownloadEndsWhenThePortIsLost()
+        Dim port = Path.Combine(Folder, "port")
+        Dim socat = Process.Start("socat", $"pty,raw,echo=0,link={port} pty,raw,echo=0,link={Path.Combine(Folder, "far")}")
+        Dim until = Now.AddSeconds(5)
+        Do Until File.Exists(port) Or Now > until
+            Threading.Thread.Sleep(50)
+        Loop
+        Form.SerialPort1.PortName = port
+        Form.GetNewBytes(False) ' opens the port
+        Data.Add(Frame("7000A_SOR", "T3", 0, {}).Take(12).ToArray())
+        socat.Kill()
+        socat.WaitForExit()
+
+        Dim download = Task.Run(Sub() Form.FindCommands())
+        until = Now.AddSeconds(10)
+        Do Until download.IsCompleted Or Now > until
+            Windows.Forms.Application.DoEvents()
+        Loop
+        Assert.True(download.IsCompleted)
+        Assert.IsType(Of IOException)(download.Exception.InnerException)
+        Assert.Null(Form.SerialPort1)
+    End Sub
+
+    ''' <summary>
     ''' The link's start as the program joins it: AfterMainLoad_Handle notes the ports there are,
     ''' the instrument stand-in comes up on a new one (a pseudo-terminal pair from socat), and the
     ''' timer's tick starts ConnectionManager, which takes the advertised baud byte, sends the
