@@ -59,9 +59,16 @@ Public Class frmDebug
             CurrentLength = 0
             TotalLength = 0
 
-            ' This only ends once at least AddressDelta bytes have arrived from the device.
+            ' This ends once at least AddressDelta bytes have arrived from the device, or when
+            ' nothing more has come for five seconds.
+            Dim Timeout As Date = Now.AddSeconds(5)
             Do
                 CurrentLength = frmMain.SerialPort1.BytesToRead
+                If CurrentLength > 0 Then Timeout = Now.AddSeconds(5)
+                If Now > Timeout Then
+                    MessageBox.Show("The OTDR sent " & TotalLength & " of " & AddressDelta & " bytes.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
+                End If
                 Array.Resize(CpyAry, CurrentLength + TotalLength)
                 TotalLength += frmMain.SerialPort1.Read(CpyAry, TotalLength, CurrentLength)
             Loop Until TotalLength >= AddressDelta
