@@ -503,7 +503,10 @@ Public Class File_Selection_Interface
             Me.Close()
             Return
         End If
-        Connect()
+        If Not Connect() Then
+            Me.Close()
+            Return
+        End If
         If Not Get_Projects() Then
             Me.Close()
             Return
@@ -521,12 +524,15 @@ Public Class File_Selection_Interface
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub Connect()
+    Private Function Connect() As Boolean
         Dim ack As Byte
         Do
             Thread.Sleep(250)
             My.Forms.frmMain.SerialPort1.Write({&HF3}, 0, 1)
+            ' An instrument that gives no answer within a second is not there.
+            Dim timeout As Date = Now.AddMilliseconds(1000)
             Do Until My.Forms.frmMain.SerialPort1.BytesToRead > 0
+                If Now > timeout Then Return False
             Loop
             ack = My.Forms.frmMain.SerialPort1.ReadByte
             If (ack = AscW("K")) Then Exit Do
@@ -536,7 +542,8 @@ Public Class File_Selection_Interface
         Thread.Sleep(250)
 
         My.Forms.frmMain.SerialPort1.ReadExisting()
-    End Sub
+        Return True
+    End Function
 
     Private Function Get_Files() As Boolean
         Dim Addr As UInt32, Gguid As UInt32, pGUID As UInt32
