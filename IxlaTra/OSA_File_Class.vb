@@ -23,7 +23,7 @@ Imports System.Runtime.Serialization.Formatters.Binary
     End Function
     Public Function DeserializeFromFile(ByVal Path As String) As Boolean
 
-        Dim BF As New BinaryFormatter
+        Dim BF As New BinaryFormatter With {.Binder = New OsaFileBinder}
 
         Try
             Using Stream As FileStream = File.OpenRead(Path)
@@ -400,5 +400,16 @@ Imports System.Runtime.Serialization.Formatters.Binary
         Array.Reverse(bytes)
         Return BitConverter.ToUInt32(bytes, 0)
     End Function
+
+    ' SerializeToFile writes only these two classes, so a file that names any other type is not
+    ' read as a saved OSA file.
+    Private Class OsaFileBinder
+        Inherits Runtime.Serialization.SerializationBinder
+        Public Overrides Function BindToType(assemblyName As String, typeName As String) As Type
+            If typeName = GetType(OSA_File_Class).FullName Then Return GetType(OSA_File_Class)
+            If typeName = GetType(HeaderClass).FullName Then Return GetType(HeaderClass)
+            Throw New Runtime.Serialization.SerializationException(typeName)
+        End Function
+    End Class
 
 End Class
