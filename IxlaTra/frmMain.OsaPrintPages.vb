@@ -21,10 +21,9 @@ Partial Public Class frmMain
         ' This is the height of the margin box, not a Y coordinate.
         Dim BottomMargin As Integer = e.MarginBounds.Bottom - TopMargin
 
-        ' Both pass range boxes must hold numbers. CDbl throws on empty or non-numeric text, which
-        ' stops the page from printing.
-        Dim PassMin As Object = CDbl(PassMinTextBox.Text)
-        Dim PassMax As Object = CDbl(PassMaxTextBox.Text)
+        ' A pass range box that does not hold a number gives NaN, so no reading is boxed as passing.
+        Dim PassMin As Object = If(IsNumeric(PassMinTextBox.Text), CDbl(PassMinTextBox.Text), Double.NaN)
+        Dim PassMax As Object = If(IsNumeric(PassMaxTextBox.Text), CDbl(PassMaxTextBox.Text), Double.NaN)
 
         Dim _Font_TimesNewRoman_10 As New Font("Times New Roman", 10, FontStyle.Regular, GraphicsUnit.Point)
         Dim _Font_Ariel_6 As New Font("Ariel", 6, FontStyle.Regular, GraphicsUnit.Point)
