@@ -218,8 +218,17 @@ Partial Public Class frmMain
         End Try
 
 
+        ' Each further file is one more block after this one. It takes this block's place after the
+        ' header, with one file fewer in the count, and is read and saved the same way.
+        If NumFiles > 1 Then
+            DataReceived = DataReceived.Take(9).Concat(DataReceived.Skip(8457)).ToArray()
+            DataReceived(7) = (NumFiles - 1) >> 8
+            DataReceived(8) = (NumFiles - 1) And 255
+            DownloadFiles2()
+        End If
+
         ' With no files the buffer collapses to one zero byte, which the caller's loop drops.
-        ' Otherwise the block stays in DataReceived for ParseSerialInput to consume.
+        ' Otherwise the last block stays in DataReceived for ParseSerialInput to consume.
         If NumFiles = 0 Then
             Array.Resize(DataReceived, 1)
             DataReceived(0) = 0
