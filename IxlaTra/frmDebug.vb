@@ -64,11 +64,14 @@ Public Class frmDebug
             Dim Timeout As Date = Now.AddSeconds(5)
             Do
                 CurrentLength = frmMain.SerialPort1.BytesToRead
-                If CurrentLength > 0 Then Timeout = Now.AddSeconds(5)
-                If Now > Timeout Then
-                    MessageBox.Show("The OTDR sent " & TotalLength & " of " & AddressDelta & " bytes.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    Exit Sub
+                If CurrentLength = 0 Then
+                    If Now > Timeout Then
+                        MessageBox.Show("The OTDR sent " & TotalLength & " of " & AddressDelta & " bytes.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Exit Sub
+                    End If
+                    Continue Do
                 End If
+                Timeout = Now.AddSeconds(5)
                 Array.Resize(CpyAry, CurrentLength + TotalLength)
                 TotalLength += frmMain.SerialPort1.Read(CpyAry, TotalLength, CurrentLength)
             Loop Until TotalLength >= AddressDelta
